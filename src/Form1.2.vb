@@ -1,0 +1,10 @@
+Option Strict Off
+Option Explicit On
+Imports System.Windows.Forms
+Imports Microsoft.VisualBasic
+Imports System
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+#Region "Windows Form Designer generated code "
+#End Region
+End Class
