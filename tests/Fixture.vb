@@ -9,6 +9,10 @@ Public Class Fixture
     Private Shared _count As Integer
     Public Form As Form1
 
+    ''' <summary>The databases of the test that ran last, to read its error log.</summary>
+    Friend Sub New(ByVal fresh As Boolean)
+    End Sub
+
     Public Sub New(Optional ByVal branchCode As String = "B01")
         _count += 1
         DatabaseName = "Branch" & _count
@@ -46,6 +50,24 @@ Public Class Fixture
         Raise(control, "OnClick")
     End Sub
 
+    ''' <summary>Clicks a control whose handler shows a message box; closes the box and returns its text.</summary>
+    Public Shared Function ClickAndCloseMessage(ByVal control As Control) As String
+        Dim text As String = Nothing
+        Dim timer As New Timer With {.Interval = 300}
+        AddHandler timer.Tick, Sub()
+                                   For Each box As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+                                       If TypeOf box Is Form1 Then Continue For
+                                       Dim field As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                       text = If(field Is Nothing, box.Text, CStr(field.GetValue(box)))
+                                       box.Close()
+                                   Next
+                               End Sub
+        timer.Start()
+        Click(control)
+        timer.Dispose()
+        Return text
+    End Function
+
     Public Function Branch(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
         Return Query(ServerName, DatabaseName, sql, values)
     End Function
@@ -68,6 +90,23 @@ Public Class Fixture
                 Return table
             End Using
         End Using
+    End Function
+
+    ''' <summary>All rows as text: values joined by |, rows by ;.</summary>
+    Public Shared Function Text(ByVal table As DataTable) As String
+        Dim rows As New List(Of String)
+        For Each row As DataRow In table.Rows
+            rows.Add(String.Join("|", Array.ConvertAll(row.ItemArray, Function(v) Convert.ToString(v, Globalization.CultureInfo.InvariantCulture))))
+        Next
+        Return String.Join(";", rows)
+    End Function
+
+    Public Function BranchRows(ByVal sql As String, ByVal ParamArray values() As Object) As String
+        Return Text(Branch(sql, values))
+    End Function
+
+    Public Function HORows(ByVal sql As String, ByVal ParamArray values() As Object) As String
+        Return Text(HO(sql, values))
     End Function
 
     Public Function BranchValue(ByVal sql As String, ByVal ParamArray values() As Object) As Object

@@ -18,7 +18,14 @@ Module TestRunner
                     Console.WriteLine("PASS " & name)
                 Catch ex As TargetInvocationException
                     failed += 1
-                    Console.WriteLine("FAIL " & name & ": " & ex.InnerException.ToString())
+                    Console.WriteLine("FAIL " & name & ": " & ex.InnerException.Message)
+                    Try
+                        Console.WriteLine("    log: " & Fixture.Text(New Fixture(False).Branch("select ErrorAt, ErrorDescription from ErrorLogTable")))
+                    Catch
+                    End Try
+                    For Each line As String In ex.InnerException.StackTrace.Split(ControlChars.Lf)
+                        If line.Contains("Tests.") Then Console.WriteLine("    " & line.Trim())
+                    Next
                 End Try
             Next
         Next

@@ -503,6 +503,8 @@ Public Class Session
     End Function
 
     Private Shared Function Convert_(ByVal k As Char, ByVal v As Object) As Object
+        ' As SQL Server converts '' to a number: 0.
+        If "ilf".IndexOf(k) >= 0 AndAlso TypeOf v Is String AndAlso CStr(v).Trim() = "" Then v = 0
         Select Case k
             Case "b"c
                 If TypeOf v Is String Then Return CStr(v) = "1" OrElse String.Equals(CStr(v), "true", StringComparison.OrdinalIgnoreCase)
