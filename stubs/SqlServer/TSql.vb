@@ -585,7 +585,7 @@ Public Class Database
             Dim hint As String = ""
             For j As Integer = part.Key To part.Value - 1
                 If t(j).Text = "*" AndAlso part.Value - part.Key <= 3 Then Return Nothing
-                If t(j).IsWord("AS") Then Exit For
+                If t(j).IsWord("AS") OrElse t(j).IsWord("SELECT") OrElse t(j).IsWord("COUNT") Then Exit For
                 If t(j).Kind = "w"c AndAlso Not (j + 1 < part.Value AndAlso t(j + 1).Text = "(") AndAlso _columnTypes.ContainsKey(t(j).Text.Trim("["c, "]"c)) Then
                     hint = _columnTypes(t(j).Text.Trim("["c, "]"c)) : Exit For
                 End If
