@@ -21,6 +21,7 @@ Public Module Program
         SchemaFile = args(2)
         Directory.CreateDirectory(DataFolder)
         Dim listener As New TcpListener(IPAddress.Loopback, Integer.Parse(args(0)))
+        listener.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
         listener.Start()
         Console.WriteLine("SQL Server stand-in listening on 127.0.0.1:" & args(0))
         While True
