@@ -13,6 +13,7 @@ Module modIntegrator
     Public conn As New ADODB.Connection
     Public conn_HO As New ADODB.Connection
     Public FTP As String
+    Public FTPServer, FTPUserId, FTPPassword As String
     Public Hour1 As Int16
     Public Minute1 As Int16
     Public gBranchCode, GBranch_Sqlstring, GHO_Sqlstring As String
@@ -114,6 +115,9 @@ Module modIntegrator
             UserId_HO = nvcol.Get("UserId_HO")
             Password_HO = nvcol.Get("Password_HO")
             connstring_HO = "user id=" & UserId_HO & ";password=" & Password_HO & ";Database=" & DatabaseName_HO & ";server=" & ServerName_HO & ";"
+            FTPServer = nvcol.Get("FTPServer")
+            FTPUserId = nvcol.Get("FTPUserId")
+            FTPPassword = nvcol.Get("FTPPassword")
         Catch ex As Exception
             WriteErrorLog(Err.Description, "GetDetails")
         End Try
@@ -277,6 +281,37 @@ Module modIntegrator
         End Try
     End Function
     Public Function FtpFile(ByVal SourceFileName As String, Optional ByVal Upload As Boolean = True, Optional ByVal TwoLevels As Boolean = False, Optional ByVal DestinationLocation As String = "", Optional ByVal BranchCode As String = "") As Boolean
+        ' The file keeps its name on the server: in the BranchCode folder when one is given, and on
+        ' an upload in two levels under DestinationLocation. A download lands in DestinationLocation
+        ' when given, else at SourceFileName.
+        Try
+            Dim remote As String = "ftp://" & FTPServer & "/"
+            If BranchCode <> "" Then remote &= BranchCode & "/"
+            If Upload And TwoLevels And DestinationLocation <> "" Then remote &= DestinationLocation & "/"
+            Dim request As FtpWebRequest = WebRequest.Create(remote & Path.GetFileName(SourceFileName))
+            request.Credentials = New NetworkCredential(FTPUserId, FTPPassword)
+            If Upload Then
+                request.Method = WebRequestMethods.Ftp.UploadFile
+                Dim data() As Byte = File.ReadAllBytes(SourceFileName)
+                Using s As Stream = request.GetRequestStream()
+                    s.Write(data, 0, data.Length)
+                End Using
+                request.GetResponse().Close()
+            Else
+                request.Method = WebRequestMethods.Ftp.DownloadFile
+                Dim target As String = IIf(DestinationLocation <> "", DestinationLocation, SourceFileName)
+                Using response As WebResponse = request.GetResponse(), s As Stream = response.GetResponseStream()
+                    Directory.CreateDirectory(Path.GetDirectoryName(target))
+                    Using f As FileStream = File.Create(target)
+                        s.CopyTo(f)
+                    End Using
+                End Using
+            End If
+            FtpFile = True
+        Catch ex As Exception
+            FtpFile = False
+            WriteErrorLog(Err.Description, "FtpFile")
+        End Try
     End Function
     Public Function getMaxTableId(ByVal TableName As String, ByVal ColumnName As String) As Decimal
         Dim rs As New ADODB.Recordset
