@@ -1,5 +1,6 @@
-' Stand-in for head office's stock web service (ObsatiaStockService.asmx): an HttpListener on
-' loopback answering, in SOAP 1.1 document/literal, the three operations the program's proxy calls.
+' Stand-in for head office's stock web service (the SOAP service src/WebReference calls): an
+' HttpListener on loopback answering, in SOAP 1.1 document/literal, the three operations the proxy
+' calls.
 ' PostBranchStock keeps the stock a branch posts in the data folder; getStock answers every other
 ' branch's stock and getStock_bybranch one branch's, as br_code, BranchStock and CentralProductCode.
 ' Usage: StockService.exe <service address> <data folder>
