@@ -311,16 +311,12 @@ Public Class Session
     Private Shared Function SkipTypeInfo(ByVal r As BinaryReader) As Integer()
         Dim type As Byte = r.ReadByte()
         Select Case type
-            Case &H26, &H68, &H6D, &H6F, &H6E, &H24
+            Case &H26, &H68, &H6D, &H6F, &H6E
                 Return New Integer() {type, r.ReadByte()}
             Case &H6A, &H6C
                 Dim size As Integer = r.ReadByte()
                 r.ReadByte()
                 Return New Integer() {type, size, r.ReadByte()}
-            Case &H2A, &H29, &H2B
-                Return New Integer() {type, r.ReadByte()}
-            Case &H28
-                Return New Integer() {type}
             Case &HA7, &HAF, &HE7, &HEF
                 Dim size As Integer = r.ReadUInt16()
                 r.ReadBytes(5)
@@ -361,7 +357,7 @@ Public Class Session
                 Return If(type = &HE7 OrElse type = &HEF, Encoding.Unicode.GetString(data), Ansi.GetString(data))
         End Select
         Dim len As Integer = r.ReadByte()
-        If len = 0 AndAlso type <> &H28 Then Return DBNull.Value
+        If len = 0 Then Return DBNull.Value
         Select Case type
             Case &H26
                 Select Case len
@@ -394,17 +390,6 @@ Public Class Session
                 Next
                 Dim value As Double = CDbl(magnitude) / Math.Pow(10, info(2))
                 Return If(sign = 0, -value, value)
-            Case &H2A, &H28
-                Dim bytes As Byte() = r.ReadBytes(len)
-                Dim timeLength As Integer = If(type = &H28, 0, len - 3)
-                Dim time As Long = 0
-                For i As Integer = timeLength - 1 To 0 Step -1
-                    time = time * 256 + bytes(i)
-                Next
-                Dim days As Integer = bytes(timeLength) Or (CInt(bytes(timeLength + 1)) << 8) Or (CInt(bytes(timeLength + 2)) << 16)
-                Return New DateTime(1, 1, 1).AddDays(days).AddTicks(CLng(time * Math.Pow(10, 7 - info(1))))
-            Case &H24
-                Return New Guid(r.ReadBytes(16)).ToString()
             Case Else
                 Return Ansi.GetString(r.ReadBytes(len))
         End Select

@@ -290,13 +290,6 @@ Public Class Database
         Return inner
     End Function
 
-    Public Function IsOutput(ByVal procName As String, ByVal param As String) As Boolean
-        Dim p As Procedure = Nothing
-        If Not _procedures.TryGetValue(procName, p) Then Return False
-        Dim i As Integer = p.Params.FindIndex(Function(x) String.Equals(x, param, StringComparison.OrdinalIgnoreCase))
-        Return i >= 0 AndAlso p.Outputs(i)
-    End Function
-
     Private Sub RunBlock(ByVal t As List(Of Token), ByVal first As Integer, ByVal last As Integer, ByVal ctx As Context)
         Dim i As Integer = first
         While i < last AndAlso Not ctx.Returned
@@ -539,8 +532,6 @@ Public Class Database
                         sb.Append("ifnull")
                     ElseIf tok.IsWord("LEFT") AndAlso nextIsParen Then
                         sb.Append("t_left")
-                    ElseIf tok.IsWord("LEN") AndAlso nextIsParen Then
-                        sb.Append("length")
                     ElseIf tok.IsWord("DATEADD") AndAlso nextIsParen AndAlso i + 2 < e Then
                         sb.Append("dateadd ( " & Quote(t(i + 2).Text))
                         depth += 1
