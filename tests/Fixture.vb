@@ -9,10 +9,6 @@ Public Class Fixture
     Private Shared _count As Integer
     Public Form As Form1
 
-    ''' <summary>The databases of the test that ran last, to read its error log.</summary>
-    Friend Sub New(ByVal fresh As Boolean)
-    End Sub
-
     Public Sub New(Optional ByVal branchCode As String = "B01")
         _count += 1
         DatabaseName = "Branch" & _count
@@ -119,10 +115,15 @@ Public Class Fixture
         Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
     End Function
 
+    ''' <summary>What the jobs of the test that ran last wrote to ErrorLogTable.</summary>
+    Public Shared Function ErrorLog() As String
+        Return Text(Query(ServerName, DatabaseName, "select ErrorAt, ErrorDescription from ErrorLogTable", New Object() {}))
+    End Function
+
     ''' <summary>A job that failed has written ErrorLogTable.</summary>
     Public Sub NoErrors()
-        Dim errors As DataTable = Branch("select ErrorAt, ErrorDescription from ErrorLogTable")
-        If errors.Rows.Count > 0 Then Throw New Exception("ErrorLogTable: " & errors.Rows(0)(0) & " / " & errors.Rows(0)(1))
+        Dim errors As String = ErrorLog()
+        If errors <> "" Then Throw New Exception("ErrorLogTable: " & errors)
     End Sub
 
     ''' <summary>The BranchUploadStatus row a job added, by its table name.</summary>

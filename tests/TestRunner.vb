@@ -20,7 +20,7 @@ Module TestRunner
                     failed += 1
                     Console.WriteLine("FAIL " & name & ": " & ex.InnerException.Message)
                     Try
-                        Console.WriteLine("    log: " & Fixture.Text(New Fixture(False).Branch("select ErrorAt, ErrorDescription from ErrorLogTable")))
+                        Console.WriteLine("    log: " & Fixture.ErrorLog())
                     Catch
                     End Try
                     For Each line As String In ex.InnerException.StackTrace.Split(ControlChars.Lf)

@@ -369,15 +369,10 @@ Public Class Session
             Case &H68 : Return r.ReadByte() <> 0
             Case &H6D : Return If(len = 4, CDbl(r.ReadSingle()), r.ReadDouble())
             Case &H6E
-                If len = 4 Then Return r.ReadInt32() / 10000.0
                 Dim high As Long = r.ReadInt32()
                 Dim low As Long = r.ReadUInt32()
                 Return ((high << 32) Or low) / 10000.0
             Case &H6F
-                If len = 4 Then
-                    Dim days As Integer = r.ReadUInt16()
-                    Return New DateTime(1900, 1, 1).AddDays(days).AddMinutes(r.ReadUInt16())
-                End If
                 Dim d As Integer = r.ReadInt32()
                 Dim ticks As UInteger = r.ReadUInt32()
                 Return New DateTime(1900, 1, 1).AddDays(d).AddMilliseconds(Math.Round(ticks / 0.3))

@@ -37,13 +37,11 @@ End Class
 Public Class Procedure
     Public Name As String
     Public Params As New List(Of String)
-    Public Defaults As New List(Of Object)
     Public Outputs As New List(Of Boolean)
     Public Body As List(Of Token)
 End Class
 
 Public Module TSql
-    Public ReadOnly NoValue As New Object
 
     Public Function Tokenize(ByVal text As String) As List(Of Token)
         Dim list As New List(Of Token)
@@ -165,16 +163,8 @@ Public Class DateAddFunction
     Public Overrides Function Invoke(ByVal args() As Object) As Object
         If args(2) Is DBNull.Value OrElse args(1) Is DBNull.Value Then Return DBNull.Value
         Dim d As DateTime = DateTime.Parse(DateText(Convert.ToString(args(2), CultureInfo.InvariantCulture)), CultureInfo.InvariantCulture)
-        Dim n As Double = Convert.ToDouble(args(1), CultureInfo.InvariantCulture)
-        Select Case CStr(args(0)).ToLowerInvariant()
-            Case "year", "yy", "yyyy" : d = d.AddYears(CInt(n))
-            Case "month", "mm", "m" : d = d.AddMonths(CInt(n))
-            Case "day", "dd", "d" : d = d.AddDays(n)
-            Case "hour", "hh" : d = d.AddHours(n)
-            Case "minute", "mi", "n" : d = d.AddMinutes(n)
-            Case "second", "ss", "s" : d = d.AddSeconds(n)
-            Case Else : Throw New SqlError("'" & CStr(args(0)) & "' is not a recognized dateadd option.")
-        End Select
+        If Not String.Equals(CStr(args(0)), "hour", StringComparison.OrdinalIgnoreCase) Then Throw New SqlError("'" & CStr(args(0)) & "' is not a recognized dateadd option.")
+        d = d.AddHours(Convert.ToDouble(args(1), CultureInfo.InvariantCulture))
         Return IsoDate(d)
     End Function
 End Class
@@ -274,13 +264,13 @@ Public Class Database
         Dim inner As New Context
         inner.Results = results
         For i As Integer = 0 To p.Params.Count - 1
-            Dim value As Object = NoValue
+            Dim value As Object
             If i < positional.Count Then
                 value = positional(i)
             ElseIf named.ContainsKey(p.Params(i)) Then
                 value = named(p.Params(i))
-            ElseIf p.Defaults(i) IsNot NoValue OrElse p.Outputs(i) Then
-                value = If(p.Defaults(i) Is NoValue, DBNull.Value, p.Defaults(i))
+            ElseIf p.Outputs(i) Then
+                value = DBNull.Value
             Else
                 Throw New SqlError("Procedure or function '" & name & "' expects parameter '" & p.Params(i) & "', which was not supplied.")
             End If
@@ -406,10 +396,9 @@ Public Class Database
             Case "SP_COLUMNS"
                 Dim rs As New ResultSet With {.IsQuery = True}
                 rs.Names.Add("COLUMN_NAME") : rs.Types.Add("varchar")
-                rs.Names.Add("TYPE_NAME") : rs.Types.Add("varchar")
                 Using cmd As New SqliteCommand("pragma table_info(" & t(s + 1).Text & ")", _cn), r As SqliteDataReader = cmd.ExecuteReader()
                     While r.Read()
-                        rs.Rows.Add(New Object() {r.GetString(1), If(r.IsDBNull(2), "", r.GetString(2))})
+                        rs.Rows.Add(New Object() {r.GetString(1)})
                     End While
                 End Using
                 ctx.Results.Add(rs)
@@ -682,16 +671,6 @@ Public Class Database
             p.Params.Add(t(part.Key).Text)
             Dim output As Boolean = t(part.Value - 1).IsWord("OUTPUT") OrElse t(part.Value - 1).IsWord("OUT")
             p.Outputs.Add(output)
-            Dim eq As Integer = t.FindIndex(part.Key, part.Value - part.Key, Function(x) x.Text = "=" AndAlso x.Kind = "p"c)
-            If eq < 0 Then
-                p.Defaults.Add(NoValue)
-            ElseIf t(eq + 1).IsWord("NULL") Then
-                p.Defaults.Add(DBNull.Value)
-            ElseIf t(eq + 1).Kind = "n"c Then
-                p.Defaults.Add(Double.Parse(t(eq + 1).Text, CultureInfo.InvariantCulture))
-            Else
-                p.Defaults.Add(t(eq + 1).Text)
-            End If
         Next
         p.Body = t.GetRange(asAt + 1, t.Count - asAt - 1)
         Return p
