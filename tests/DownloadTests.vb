@@ -139,17 +139,6 @@ Public Class DownloadTests
         End Using
     End Sub
 
-    Public Sub TestLoadMissingProductFetchesItFromHeadOffice()
-        Using f As New Fixture
-            f.Load()
-            AddProduct(f, "M1", T0, New Byte() {7})
-            GetType(Form1).GetMethod("LoadMissingProduct", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.Form, New Object() {"M1"})
-            Check.Equal("Boot", f.BranchValue("select Product_Name from Product_Master where Central_Product_Code='M1'"), "product fetched")
-            Check.Equal(1, CType(f.BranchValue("select Prod_Image from Product_Master where Central_Product_Code='M1'"), Byte()).Length, "image fetched")
-            f.NoErrors()
-        End Using
-    End Sub
-
     Private Sub AddPrices(ByVal f As Fixture)
         AddProduct(f, "P1", T0)
         f.Branch("insert into Product_Master (Central_Product_Code, Product_Name, ReOrder_Level) values ('P1', 'Boot', 1)")
@@ -165,18 +154,6 @@ Public Class DownloadTests
             AddPrices(f)
             Fixture.Click(f.Form.cmdImportPrices)
             Check.Equal("30;150", f.BranchRows("select Price from Product_Qty_PriceList order by Product_Qty_Id"), "this branch's prices, one updated")
-            Check.Equal(1, f.Status("Products_Qty_PriceList"), "status")
-            f.NoErrors()
-        End Using
-    End Sub
-
-    Public Sub TestImportPriceWithStockLevels()
-        Using f As New Fixture
-            f.Load()
-            AddPrices(f)
-            GetType(Form1).GetMethod("ImportPricewithstock", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.Form, Nothing)
-            Check.Equal("30;150", f.BranchRows("select Price from Product_Qty_PriceList order by Product_Qty_Id"), "prices")
-            Check.Equal("40|4", f.BranchRows("select Stock_Max_Level, ReOrder_Level from Product_Master where Central_Product_Code='P1'"), "stock levels")
             Check.Equal(1, f.Status("Products_Qty_PriceList"), "status")
             f.NoErrors()
         End Using

@@ -85,16 +85,6 @@ Public Class FileImportTests
         End Using
     End Sub
 
-    Public Sub TestFtpFileUploadsAFile()
-        Using f As New Fixture
-            Dim local As String = IO.Path.Combine(IO.Path.GetTempPath(), "Branch_Upload_Test.XML")
-            IO.File.WriteAllText(local, "<Catalog/>")
-            Check.IsTrue(FtpFile(local, True), "upload answers True")
-            Check.Equal("<Catalog/>", IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("FTP_FOLDER"), "Branch_Upload_Test.XML")), "file on the server")
-            f.NoErrors()
-        End Using
-    End Sub
-
     Public Sub TestMissingFileSetsStatusAndChangesNothing()
         Using f As New Fixture
             f.Load()

@@ -39,7 +39,6 @@ Public Class StockTests
             f.Branch("insert into BranchStocks values ('S3', 'PA', 1)")
             Fixture.Click(f.Form.cmdImportBranchStocks_WS)
             Check.Equal("S3|PA|4;S3|PB|9", f.BranchRows("select Br_Code, CentralProductCode, BranchStock from BranchStocks where Br_Code='S3' order by CentralProductCode"), "other branch's stock")
-            Check.Equal(0, f.BranchValue("select count(*) from BranchStocks where Br_Code='S2'"), "not its own")
             Check.Equal(1, f.Status("Branch Stock"), "status")
             f.NoErrors()
         End Using

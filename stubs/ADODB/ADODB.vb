@@ -13,14 +13,11 @@ Namespace ADODB
 
     Public Enum CursorTypeEnum
         adOpenForwardOnly = 0
-        adOpenKeyset = 1
         adOpenDynamic = 2
-        adOpenStatic = 3
     End Enum
 
     Public Enum LockTypeEnum
         adLockReadOnly = 1
-        adLockPessimistic = 2
         adLockOptimistic = 3
     End Enum
 

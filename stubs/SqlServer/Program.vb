@@ -72,8 +72,6 @@ Public Class Session
                     Case &H10 : Login(message, w)
                     Case &H1 : Batch(message, w)
                     Case &H3 : Rpc(message, w)
-                    Case &H6 : Done(w, &HFD, &H20, 0)
-                    Case &HE : Done(w, &HFD, 0, 0)
                 End Select
                 Send(reply.ToArray())
             End While
@@ -313,15 +311,15 @@ Public Class Session
         Select Case type
             Case &H26, &H68, &H6D, &H6F, &H6E
                 Return New Integer() {type, r.ReadByte()}
-            Case &H6A, &H6C
+            Case &H6C
                 Dim size As Integer = r.ReadByte()
                 r.ReadByte()
                 Return New Integer() {type, size, r.ReadByte()}
-            Case &HA7, &HAF, &HE7, &HEF
+            Case &HA7, &HAF, &HE7
                 Dim size As Integer = r.ReadUInt16()
                 r.ReadBytes(5)
                 Return New Integer() {type, size}
-            Case &HA5, &HAD
+            Case &HA5
                 Return New Integer() {type, r.ReadUInt16()}
             Case Else
                 Throw New NotSupportedException("parameter type 0x" & type.ToString("X2"))
@@ -344,7 +342,7 @@ Public Class Session
         Dim info As Integer() = SkipTypeInfo(r)
         Dim type As Integer = info(0)
         Select Case type
-            Case &HA7, &HAF, &HE7, &HEF, &HA5, &HAD
+            Case &HA7, &HAF, &HE7, &HA5
                 Dim data As Byte()
                 If info(1) = &HFFFF Then
                     data = ReadPlp(r)
@@ -353,8 +351,8 @@ Public Class Session
                     data = If(length = &HFFFF, Nothing, r.ReadBytes(length))
                 End If
                 If data Is Nothing Then Return DBNull.Value
-                If type = &HA5 OrElse type = &HAD Then Return data
-                Return If(type = &HE7 OrElse type = &HEF, Encoding.Unicode.GetString(data), Ansi.GetString(data))
+                If type = &HA5 Then Return data
+                Return If(type = &HE7, Encoding.Unicode.GetString(data), Ansi.GetString(data))
         End Select
         Dim len As Integer = r.ReadByte()
         If len = 0 Then Return DBNull.Value
@@ -376,7 +374,7 @@ Public Class Session
                 Dim d As Integer = r.ReadInt32()
                 Dim ticks As UInteger = r.ReadUInt32()
                 Return New DateTime(1900, 1, 1).AddDays(d).AddMilliseconds(Math.Round(ticks / 0.3))
-            Case &H6A, &H6C
+            Case &H6C
                 Dim sign As Byte = r.ReadByte()
                 Dim bytes As Byte() = r.ReadBytes(len - 1)
                 Dim magnitude As Decimal = 0
@@ -394,28 +392,14 @@ Public Class Session
         w.Write(CByte(&HAC)) : w.Write(CUShort(ordinal))
         WriteBVarchar(w, name)
         w.Write(CByte(1)) : w.Write(0) : w.Write(CUShort(1))
-        Select Case type(0)
-            Case &HA7, &HAF, &HE7, &HEF
-                w.Write(type)
-                Dim unicode As Boolean = type(0) = &HE7 OrElse type(0) = &HEF
-                Dim data As Byte() = Nothing
-                If value IsNot DBNull.Value AndAlso value IsNot Nothing Then data = If(unicode, Encoding.Unicode, Ansi).GetBytes(Convert.ToString(value, CultureInfo.InvariantCulture))
-                If BitConverter.ToUInt16(type, 1) = &HFFFF Then
-                    WritePlp(w, data)
-                ElseIf data Is Nothing Then
-                    w.Write(CUShort(&HFFFF))
-                Else
-                    w.Write(CUShort(data.Length)) : w.Write(data)
-                End If
-            Case Else
-                w.Write(CByte(&HE7)) : w.Write(CUShort(8000)) : w.Write(Collation)
-                If value Is DBNull.Value OrElse value Is Nothing Then
-                    w.Write(CUShort(&HFFFF))
-                Else
-                    Dim data As Byte() = Encoding.Unicode.GetBytes(Convert.ToString(value, CultureInfo.InvariantCulture))
-                    w.Write(CUShort(data.Length)) : w.Write(data)
-                End If
-        End Select
+        ' The program's only OUTPUT parameters are varchar: answered in the type they came in.
+        w.Write(type)
+        If value Is DBNull.Value OrElse value Is Nothing Then
+            w.Write(CUShort(&HFFFF))
+        Else
+            Dim data As Byte() = Ansi.GetBytes(Convert.ToString(value, CultureInfo.InvariantCulture))
+            w.Write(CUShort(data.Length)) : w.Write(data)
+        End If
     End Sub
 
     Private Shared Sub WritePlp(ByVal w As BinaryWriter, ByVal data As Byte())

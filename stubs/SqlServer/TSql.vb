@@ -37,7 +37,6 @@ End Class
 Public Class Procedure
     Public Name As String
     Public Params As New List(Of String)
-    Public Outputs As New List(Of Boolean)
     Public Body As List(Of Token)
 End Class
 
@@ -269,8 +268,6 @@ Public Class Database
                 value = positional(i)
             ElseIf named.ContainsKey(p.Params(i)) Then
                 value = named(p.Params(i))
-            ElseIf p.Outputs(i) Then
-                value = DBNull.Value
             Else
                 Throw New SqlError("Procedure or function '" & name & "' expects parameter '" & p.Params(i) & "', which was not supplied.")
             End If
@@ -375,14 +372,8 @@ Public Class Database
                 If t(s + 1).Kind = "v"c Then
                     ctx.Vars(t(s + 1).Text) = Scalar(t, s + 3, e, "select ", ctx)
                 End If
-            Case "DECLARE"
-                For Each part As KeyValuePair(Of Integer, Integer) In Split(t, s + 1, e)
-                    Dim eq As Integer = t.FindIndex(part.Key, part.Value - part.Key, Function(x) x.Text = "=" AndAlso x.Kind = "p"c)
-                    ctx.Vars(t(part.Key).Text) = If(eq < 0, DBNull.Value, Scalar(t, eq + 1, part.Value, "select ", ctx))
-                Next
             Case "RETURN"
                 ctx.Returned = True
-            Case "PRINT"
             Case "EXEC", "EXECUTE"
                 CallFromTokens(t, s + 1, e, ctx)
             Case "CREATE"
@@ -429,28 +420,14 @@ Public Class Database
         Return parts
     End Function
 
+    ''' <summary>EXEC name with its arguments by position.</summary>
     Private Sub CallFromTokens(ByVal t As List(Of Token), ByVal s As Integer, ByVal e As Integer, ByVal ctx As Context)
-        Dim name As String = t(s).Text
-        While s + 2 < e AndAlso t(s + 1).Text = "." : s += 2 : name = t(s).Text : End While
-        name = name.Trim("["c, "]"c)
         Dim positional As New List(Of Object)
-        Dim named As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-        Dim outputs As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         For Each part As KeyValuePair(Of Integer, Integer) In Split(t, s + 1, e)
-            Dim a As Integer = part.Key, b As Integer = part.Value
-            If b <= a Then Throw New SqlError("Incorrect syntax near ','.")
-            If b - a > 1 AndAlso (t(b - 1).IsWord("OUTPUT") OrElse t(b - 1).IsWord("OUT")) Then b -= 1
-            If b - a > 2 AndAlso t(a).Kind = "v"c AndAlso t(a + 1).Text = "=" Then
-                named(t(a).Text) = Evaluate(t, a + 2, b, ctx)
-                If t(a + 2).Kind = "v"c Then outputs(t(a).Text) = t(a + 2).Text
-            Else
-                positional.Add(Evaluate(t, a, b, ctx))
-            End If
+            If part.Value <= part.Key Then Throw New SqlError("Incorrect syntax near ','.")
+            positional.Add(Evaluate(t, part.Key, part.Value, ctx))
         Next
-        Dim inner As Context = CallProcedure(name, positional, named, ctx.Results)
-        For Each pair As KeyValuePair(Of String, String) In outputs
-            ctx.Vars(pair.Value) = inner.Vars(pair.Key)
-        Next
+        CallProcedure(t(s).Text, positional, New Dictionary(Of String, Object), ctx.Results)
     End Sub
 
     Private Function Evaluate(ByVal t As List(Of Token), ByVal a As Integer, ByVal b As Integer, ByVal ctx As Context) As Object
@@ -502,11 +479,7 @@ Public Class Database
             Dim tok As Token = t(i)
             Dim nextIsParen As Boolean = i + 1 < e AndAlso t(i + 1).Text = "(" AndAlso t(i + 1).Kind = "p"c
             If tok.IsWord("TOP") AndAlso i > s AndAlso (t(i - 1).IsWord("SELECT") OrElse t(i - 1).IsWord("DISTINCT") OrElse t(i - 1).IsWord("ALL")) Then
-                If nextIsParen Then
-                    limits.Add(New KeyValuePair(Of Integer, String)(depth, t(i + 2).Text)) : i += 4
-                Else
-                    limits.Add(New KeyValuePair(Of Integer, String)(depth, t(i + 1).Text)) : i += 2
-                End If
+                limits.Add(New KeyValuePair(Of Integer, String)(depth, t(i + 1).Text)) : i += 2
                 Continue While
             End If
             If tok.Kind = "p"c AndAlso tok.Text = "(" Then depth += 1
@@ -553,7 +526,7 @@ Public Class Database
     Private Function SelectHints(ByVal t As List(Of Token), ByVal s As Integer, ByVal e As Integer) As List(Of String)
         Dim i As Integer = s + 1
         If i < e AndAlso (t(i).IsWord("DISTINCT") OrElse t(i).IsWord("ALL")) Then i += 1
-        If i < e AndAlso t(i).IsWord("TOP") Then i += If(t(i + 1).Text = "(", 4, 2)
+        If i < e AndAlso t(i).IsWord("TOP") Then i += 2
         Dim depth As Integer = 0, stop_ As Integer = e
         For j As Integer = i To e - 1
             If t(j).Text = "(" Then depth += 1
@@ -632,7 +605,7 @@ Public Class Database
                 Dim identity As Boolean = False
                 For j As Integer = part.Key To part.Value - 1
                     If t(j).IsWord("IDENTITY") Then identity = True
-                    If Not (t(j).IsWord("CLUSTERED") OrElse t(j).IsWord("NONCLUSTERED")) Then words.Add(If(t(j).Kind = "s"c, Quote(t(j).Text), t(j).Text))
+                    words.Add(If(t(j).Kind = "s"c, Quote(t(j).Text), t(j).Text))
                 Next
                 Dim def As String = String.Join(" ", words)
                 Dim type As String = If(part.Value - part.Key > 1, t(part.Key + 1).Text.ToLowerInvariant(), "")
@@ -656,8 +629,6 @@ Public Class Database
         Dim p As New Procedure
         Dim i As Integer = 2
         p.Name = t(i).Text
-        While t(i + 1).Text = "." : i += 2 : p.Name = t(i).Text : End While
-        p.Name = p.Name.Trim("["c, "]"c)
         i += 1
         Dim asAt As Integer = i, depth As Integer = 0
         While Not (depth = 0 AndAlso t(asAt).IsWord("AS"))
@@ -669,8 +640,6 @@ Public Class Database
         If s < e AndAlso t(s).Text = "(" AndAlso MatchParen(t, s, e) = e - 1 Then s += 1 : e -= 1
         For Each part As KeyValuePair(Of Integer, Integer) In Split(t, s, e)
             p.Params.Add(t(part.Key).Text)
-            Dim output As Boolean = t(part.Value - 1).IsWord("OUTPUT") OrElse t(part.Value - 1).IsWord("OUT")
-            p.Outputs.Add(output)
         Next
         p.Body = t.GetRange(asAt + 1, t.Count - asAt - 1)
         Return p
