@@ -288,24 +288,14 @@ Module modIntegrator
             Dim remote As String = "ftp://" & FTPServer & "/"
             If BranchCode <> "" Then remote &= BranchCode & "/"
             If Upload And TwoLevels And DestinationLocation <> "" Then remote &= DestinationLocation & "/"
-            Dim request As FtpWebRequest = WebRequest.Create(remote & Path.GetFileName(SourceFileName))
-            request.Credentials = New NetworkCredential(FTPUserId, FTPPassword)
+            Dim client As New WebClient
+            client.Credentials = New NetworkCredential(FTPUserId, FTPPassword)
             If Upload Then
-                request.Method = WebRequestMethods.Ftp.UploadFile
-                Dim data() As Byte = File.ReadAllBytes(SourceFileName)
-                Using s As Stream = request.GetRequestStream()
-                    s.Write(data, 0, data.Length)
-                End Using
-                request.GetResponse().Close()
+                client.UploadFile(remote & Path.GetFileName(SourceFileName), SourceFileName)
             Else
-                request.Method = WebRequestMethods.Ftp.DownloadFile
                 Dim target As String = IIf(DestinationLocation <> "", DestinationLocation, SourceFileName)
-                Using response As WebResponse = request.GetResponse(), s As Stream = response.GetResponseStream()
-                    Directory.CreateDirectory(Path.GetDirectoryName(target))
-                    Using f As FileStream = File.Create(target)
-                        s.CopyTo(f)
-                    End Using
-                End Using
+                Directory.CreateDirectory(Path.GetDirectoryName(target))
+                client.DownloadFile(remote & Path.GetFileName(SourceFileName), target)
             End If
             FtpFile = True
         Catch ex As Exception

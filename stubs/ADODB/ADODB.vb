@@ -194,11 +194,7 @@ Namespace ADODB
                     End If
                 Next
                 If original Is Nothing Then
-                    If columns.Count = 0 Then
-                        cmd.CommandText = "insert into " & _table & " default values"
-                    Else
-                        cmd.CommandText = "insert into " & _table & " (" & String.Join(",", columns) & ") values (" & String.Join(",", parameters) & ")"
-                    End If
+                    cmd.CommandText = "insert into " & _table & " (" & String.Join(",", columns) & ") values (" & String.Join(",", parameters) & ")"
                 ElseIf sets.Count > 0 Then
                     Dim conditions As New List(Of String)
                     If _where IsNot Nothing Then conditions.Add("(" & _where & ")")

@@ -92,9 +92,6 @@ Public Module Program
     End Function
 
     Private Function StockFile(ByVal branch As String) As String
-        For Each c As Char In Path.GetInvalidFileNameChars()
-            branch = branch.Replace(c, "_"c)
-        Next
         Return Path.Combine(DataFolder, "stock_" & branch & ".xml")
     End Function
 
