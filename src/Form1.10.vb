@@ -48,6 +48,7 @@ Partial Public Class Form1
             ' Leaving here skips the BranchUploadStatus update, so the status changes only when
             ' the loop runs to the end.
             WriteErrorLog(Err.Description, "cmdExportSalesMaster_Click")
+            Call CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -66,7 +67,7 @@ Partial Public Class Form1
         Me.Enabled = False
         Dim StartTime As Date = Now
         Dim UploadTime As Long
-        Dim LastIDUploaded As Decimal = GetMaxID_Upload("Sales_Mst")
+        Dim LastIDUploaded As Decimal = GetMaxID_Upload("Sales_dtl")
 
         Dim qry As String = "Select Sales_Order_DtlId,Sales_OrderID,CentralProductCode,isNull(SupplierCode,'')  as SupplierCode,ProductDescription,Qty,isNull(DiscountType,'') as DiscountType,isNull(DiscountValue,0) as DiscountValue,isNull(ReasonForDiscount,'') as ReasonForDiscount,isNull(PromotionalDiscountType,'') as PromotionalDiscountType,isNull(PromotionalDiscountValue,0) as PromotionalDiscountValue,VatAmt,UnitOfSale,UnitPrice,TotalLinePrice,VatPercentage,CostPrice,isNull(OverallDiscPercentage,0) as OverallDiscPercentage,'0001' as EmployeeLinkedToSales,'" & FixQuotes(gBranchCode) & "' as Br_Code " & _
                                 " from Sales_dtl where (Transferred is null or Transferred=0) "
@@ -123,6 +124,7 @@ Partial Public Class Form1
             Exit Sub
         End Try
         conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & LastIDUploaded)
+        Call CloseSQLConnection()
         Me.Enabled = True
     End Sub
 
@@ -135,7 +137,7 @@ Partial Public Class Form1
         Me.Enabled = False
         Dim StartTime As Date = Now
         Dim UploadTime As Long
-        Dim LastIDUploaded As Decimal = GetMaxID_Upload("Refund_Mst")
+        Dim LastIDUploaded As Decimal = GetMaxID_Upload("Refund_Detail")
 
         'Export Refund Detail
         Dim qry As String = "Select Refund_DtlID,Refund_MstId,RefundQty,RefundUnitPrice,RefundProductCode,isNull(RefundSupplierCode,'') as RefundSupplierCode,RefundProductDescription,RefundLinePrice,RefundLineVat,RefundUnit,Refund_VatPercentage,'" & FixQuotes(gBranchCode) & "' as Br_Code,isNull(CostPrice,0) as CostPrice from Refund_Detail where (Transferred is Null or Transferred=0)"

@@ -29,6 +29,7 @@ Partial Public Class Form1
             reader.Close()
         Catch Ex As Exception
             WriteErrorLog(Err.Description, "cmdExportPaymentDetails_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -286,6 +287,9 @@ Partial Public Class Form1
             OpenSQLConnection()
 
         Catch ex As Exception
+            ' A cycle that stops here lets the next tick start again.
+            UploadStarted = False
+            lblStatus.Visible = False
         End Try
 
     End Sub

@@ -30,7 +30,7 @@ Partial Public Class Form1
             rs.Close()
             Call ExcuteQry_SqlConn_Scalar("Delete from Products_Colors_List where ColorID not in (Select IDValue from DeletedTableIDS where TableName='Colors')", sqlConn)
             rs = GetValues_sql("Select ColorID,ColorName,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime" & _
-                " from Products_Colors_List where ModifiedDateTime>'" & FormatDateAlongTime(MaxDate) & "'  order by ModifiedDateTime", sqlConn_HO)
+                " from Products_Colors_List where ModifiedDateTime>='" & FormatDateAlongTime(MaxDate) & "'  order by ModifiedDateTime", sqlConn_HO)
             While rs.Read
                 Call ExcuteQry_SqlConn_Scalar("AddOrUpdate_Color " & GetDecimalValue(rs.Item("ColorID")) & ",'" & FixQuotes(rs.Item("ColorName")) & "','0001','" & FormatDateAlongTime(rs.Item("CreatedDateTime")) & "','" & FormatDateAlongTime(rs.Item("ModifiedDateTime")) & "','" & gBranchCode & "'", sqlConn)
             End While
@@ -38,6 +38,7 @@ Partial Public Class Form1
         Catch ex As Exception
             WriteErrorLog(Err.Description, Ts)
             WriteErrorLog(Err.Description, "Error at Colors download...CMDSIZES_Click")
+            Call CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -71,14 +72,14 @@ Partial Public Class Form1
             Call ExcuteQry_SqlConn_Scalar("Delete from Sizes_Master where SizesMasterID not in (Select IDValue from DeletedTableIDS where TableName='Sizes Master')", sqlConn)
 
             rs = GetValues_sql("Select SizesMasterID,SizeName,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime" & _
-                " from Sizes_Master where ModifiedDateTime>'" & FormatDateAlongTime(MaxDatesize) & "'  order by ModifiedDateTime", sqlConn_HO)
+                " from Sizes_Master where ModifiedDateTime>='" & FormatDateAlongTime(MaxDatesize) & "'  order by ModifiedDateTime", sqlConn_HO)
             While rs.Read
                 Call ExcuteQry_SqlConn_Scalar("AddOrUpdate_SizesMaster " & GetDecimalValue(rs.Item("SizesMasterID")) & ",'" & FixQuotes(rs.Item("SizeName")) & "','0001','" & FormatDateAlongTime(rs.Item("CreatedDateTime")) & "','" & FormatDateAlongTime(rs.Item("ModifiedDateTime")) & "','" & gBranchCode & "'", sqlConn)
             End While
             rs.Close()
             rs = GetValues_sql("Select SizeDtlId,Size_MasterID,SizeDtlName from Sizes_dtl" & _
                 " where Size_MasterID in (Select SizesMasterID" & _
-                " from Sizes_Master where ModifiedDateTime>'" & FormatDateAlongTime(MaxDatesize) & "')", sqlConn_HO)
+                " from Sizes_Master where ModifiedDateTime>='" & FormatDateAlongTime(MaxDatesize) & "')", sqlConn_HO)
             While rs.Read
                 Call ExcuteQry_SqlConn_Scalar("AddOrUpdate_SizesDetail " & GetDecimalValue(rs.Item("SizeDtlId")) & "," & GetDecimalValue(rs.Item("Size_MasterID")) & ",'" & FixQuotes(rs.Item("SizeDtlName")) & "','" & gBranchCode & "'", sqlConn)
             End While
@@ -86,6 +87,7 @@ Partial Public Class Form1
             Call CloseSQLConnection()
         Catch ex As Exception
             WriteErrorLog(Err.Description, "Error at sizes download...CMDSIZES_Click")
+            Call CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -135,8 +137,8 @@ Partial Public Class Form1
                 Dim ws As New WebReference.ObsatiaStockService
                 ws.Url = FTP
                 ws.Timeout = 14400000
-                ExcuteQry_SqlConn_Scalar("Update BranchStocks set BranchStock=0 where Br_Code='" & FixQuotes(BrRs.Rows(i).Item(0)) & "'", sqlConn)
                 ds = ws.getStock_bybranch(BrRs.Rows(i).Item(0))
+                ExcuteQry_SqlConn_Scalar("Update BranchStocks set BranchStock=0 where Br_Code='" & FixQuotes(BrRs.Rows(i).Item(0)) & "'", sqlConn)
                 For j As Integer = 0 To ds.Tables(0).Rows.Count - 1
                     ExcuteQry_SqlConn_Scalar("AddOrModify_BranchStock '" & FixQuotes(ds.Tables(0).Rows(j).Item("br_code")) & "'," & GetDecimalValue(ds.Tables(0).Rows(j).Item("BranchStock")) & ",'" & FixQuotes(ds.Tables(0).Rows(j).Item("CentralProductCode")) & "'", sqlConn)
                 Next
@@ -146,6 +148,7 @@ Partial Public Class Form1
             Call CloseSQLConnection()
         Catch ex As Exception
             WriteErrorLog(Err.Description, "ImportBranchesStock_1")
+            Call CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -173,7 +176,7 @@ Partial Public Class Form1
             BRs = Loaddatatable("Select BranchCode from Branches_List", GBranch_Sqlstring)
             For i As Integer = 0 To BRs.Rows.Count - 1
                 MaxDatorsBR = Loaddatatable("Select isNull(max(modifiedDateTime),'01/01/1900') from CreditNote where Br_code='" & FixQuotes(BRs.Rows(i).Item("BranchCode")) & "'", GBranch_Sqlstring)
-                Modified = Loaddatatable("Select * from Creditnote where Br_code='" & FixQuotes(BRs.Rows(i).Item("BranchCode")) & "' and ModifiedDateTime>'" & FormatDateAlongTime(MaxDatorsBR.Rows(0).Item(0)) & "' order by ModifiedDateTime", GHO_Sqlstring)
+                Modified = Loaddatatable("Select * from Creditnote where Br_code='" & FixQuotes(BRs.Rows(i).Item("BranchCode")) & "' and ModifiedDateTime>='" & FormatDateAlongTime(MaxDatorsBR.Rows(0).Item(0)) & "' order by ModifiedDateTime", GHO_Sqlstring)
                 For j As Integer = 0 To Modified.Rows.Count - 1
                     ExcuteQry_SqlConn_Scalar("InsertorUpdateCreditNote '" & FixQuotes(Modified.Rows(j).Item("CreditNoteID") & "") & "'," & GetDecimalValue(Modified.Rows(j).Item("CreditValue")) & ",'" & FormatDateAlongTime(Modified.Rows(j).Item("GeneratedDate")) & "'," & GetDecimalValue(Modified.Rows(j).Item("VoidValue")) & "," & IIf(Modified.Rows(j).Item("Picked") = False, 0, 1) & ",'" & FormatDateAlongTime(Modified.Rows(j).Item("CreatedDateTime")) & "','" & FormatDateAlongTime(Modified.Rows(j).Item("ModifiedDateTime")) & "'," & IIf(GetBitValue(Modified.Rows(j).Item("Transferred")) = False, 0, 1) & ",'" & FixQuotes(Modified.Rows(j).Item("Br_Code") & "") & "'," & GetDecimalValue(Modified.Rows(j).Item("OrderRef")) & ",'" & FixQuotes(Modified.Rows(j).Item("ReceivedBr_Code") & "") & "'", sqlConn)
                 Next
@@ -183,7 +186,7 @@ Partial Public Class Form1
             BRs.Dispose()
             BRs = Nothing
             MaxDatorsBR = Loaddatatable("Select isNull(max(modifiedDateTime),'01/01/1900') from CreditNote where Br_code='" & gBranchCode & "'", GHO_Sqlstring)
-            ds = Loaddatatable("Select * from Creditnote where Br_code='" & gBranchCode & "' and ModifiedDateTime>'" & FormatDateAlongTime(MaxDatorsBR.Rows(0).Item(0)) & "' order by ModifiedDateTime", GBranch_Sqlstring)
+            ds = Loaddatatable("Select * from Creditnote where Br_code='" & gBranchCode & "' and ModifiedDateTime>='" & FormatDateAlongTime(MaxDatorsBR.Rows(0).Item(0)) & "' order by ModifiedDateTime", GBranch_Sqlstring)
             For j As Integer = 0 To ds.Rows.Count - 1
                 ExcuteQry_SqlConn_Scalar("InsertorUpdateCreditNote '" & FixQuotes(ds.Rows(j).Item("CreditNoteID") & "") & "'," & GetDecimalValue(ds.Rows(j).Item("CreditValue")) & ",'" & FormatDateAlongTime(ds.Rows(j).Item("GeneratedDate")) & "'," & GetDecimalValue(ds.Rows(j).Item("VoidValue")) & "," & IIf(ds.Rows(j).Item("Picked") = False, 0, 1) & ",'" & FormatDateAlongTime(ds.Rows(j).Item("CreatedDateTime")) & "','" & FormatDateAlongTime(ds.Rows(j).Item("ModifiedDateTime")) & "'," & IIf(GetBitValue(ds.Rows(j).Item("Transferred")) = False, 0, 1) & ",'" & FixQuotes(ds.Rows(j).Item("Br_Code") & "") & "'," & GetDecimalValue(ds.Rows(j).Item("OrderRef")) & ",'" & FixQuotes(ds.Rows(j).Item("ReceivedBr_Code") & "") & "'", sqlConn_HO)
             Next
@@ -192,6 +195,7 @@ Partial Public Class Form1
             Me.Enabled = True
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdExportNImportCreditNotes_Click")
+            Call CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub

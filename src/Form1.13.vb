@@ -42,7 +42,8 @@ Partial Public Class Form1
                     "," & GetDecimalValue(RS.Rows(irow).Item("ConversionVatPercentage")) & _
                     "," & IIf(GetBitValue(RS.Rows(irow).Item("ServiceLocation")) = False, 0, 1) & _
                     "," & IIf(GetBitValue(RS.Rows(irow).Item("ExternalBranch")) = False, 0, 1) & ")"
-                ExcuteQry_SqlConn_Scalar(sql, sqlConn_HO)
+                ' A row head office does not take ends the run, so that the next run sends it again.
+                If Not ExcuteQry_SqlConn_Scalar(sql, sqlConn_HO) Then Throw New Exception("Stock history not sent from transaction " & RS.Rows(irow).Item("TransactionID"))
             Next
             RS.Dispose()
             rStock.Dispose()
@@ -51,8 +52,10 @@ Partial Public Class Form1
             Me.Enabled = True
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdExportStockHistory_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
+            Exit Sub
         End Try
         CloseSQLConnection()
         conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & pkey)
@@ -113,8 +116,10 @@ Partial Public Class Form1
         Catch ex As Exception
             Me.Enabled = True
             WriteErrorLog(Err.Description & "  " & Sqlstring, "cmdImportBranchStocks_WS_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
+            Exit Sub
         End Try
         conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & pkey)
         CloseSQLConnection()
@@ -140,6 +145,7 @@ Partial Public Class Form1
             RS.Close()
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdEmployeeWorkingHours_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub

@@ -42,8 +42,8 @@ Partial Public Class Form1
         conn.Execute("Update ProductDefinitionsList set ModifiedDateTime='01/01/1900' where ModifiedDateTime is Null")
         ' Disabled while copying so the import cannot be started again before it finishes.
         Me.Enabled = False
-        ' Read before copying; the upload is only marked done after both tables finish without
-        ' error.
+        ' Read before copying; each table's upload entry is marked done once that table finishes
+        ' without error.
         Dim LastID As Decimal = GetMaxID_Upload("ProductDefinitionsList")
         Dim SyncCode As String
         Dim AccountCode As String
@@ -58,8 +58,9 @@ Partial Public Class Form1
             If rs.Rows.Count > 0 Then UpdatedDateTime = rs.Rows(0)(0)
             rs.Dispose()
             ' Rows arrive oldest first, so if the loop stops partway, the branch maximum equals
-            ' the last applied row and the next run resumes right after it.
-            rs = Loaddatatable("Select ProductDefinitionID,ProductDefinition,'0001' as CreatedBy,CreatedDateTime,'0001' as ModifiedBy,ModifiedDateTime,Is_Deleted from ProductDefinitionsList where ModifiedDateTime>'" & FormatDateAlongTime(UpdatedDateTime) & "'  order by ModifiedDateTime", GHO_Sqlstring)
+            ' the last applied row and the next run resumes from its time, taking again the rows
+            ' that share it.
+            rs = Loaddatatable("Select ProductDefinitionID,ProductDefinition,'0001' as CreatedBy,CreatedDateTime,'0001' as ModifiedBy,ModifiedDateTime,Is_Deleted from ProductDefinitionsList where ModifiedDateTime>='" & FormatDateAlongTime(UpdatedDateTime) & "'  order by ModifiedDateTime", GHO_Sqlstring)
 
             For i = 0 To rs.Rows.Count - 1
                 ' IDs are kept the same as head office, so an existing ID means update and a
@@ -76,13 +77,15 @@ Partial Public Class Form1
             rs.Dispose()
         Catch
             Call WriteErrorLog(Err.Description, "cmdImportProductAttributes1_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
         End Try
+        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & LastID)
         conn.Execute("Update ProductAtrributesLinking set ModifiedDateTime='01/01/1900' where ModifiedDateTime is Null")
         Me.Enabled = False
-        ' LastID is replaced here, so only this table's upload entry is marked done at the end.
+        ' LastID is replaced here by the linking table's own upload entry.
         LastID = GetMaxID_Upload("ProductAtrributesLinking")
         Try
             Dim rs As DataTable
@@ -94,7 +97,7 @@ Partial Public Class Form1
             rs.Dispose()
             ' AttributeDesc is read as '' when null, so the quoted string in the update and insert
             ' always has a value.
-            rs = Loaddatatable("Select ProductAtrributeID,AttributeID,isNull(AttributeDesc,'') as AttributeDesc,MainProductCode,'0001' as CreatedBy,CreatedDateTime,'0001' as ModifiedBy,ModifiedDateTime,Is_Deleted from ProductAtrributesLinking where ModifiedDateTime>'" & FormatDateAlongTime(UpdatedDateTime) & "'  order by ModifiedDateTime", GHO_Sqlstring)
+            rs = Loaddatatable("Select ProductAtrributeID,AttributeID,isNull(AttributeDesc,'') as AttributeDesc,MainProductCode,'0001' as CreatedBy,CreatedDateTime,'0001' as ModifiedBy,ModifiedDateTime,Is_Deleted from ProductAtrributesLinking where ModifiedDateTime>='" & FormatDateAlongTime(UpdatedDateTime) & "'  order by ModifiedDateTime", GHO_Sqlstring)
 
             For i = 0 To rs.Rows.Count - 1
                 rs1 = Loaddatatable("Select * from ProductAtrributesLinking where ProductAtrributeID=" & rs.Rows(i)("ProductAtrributeID"), GBranch_Sqlstring)
@@ -108,6 +111,7 @@ Partial Public Class Form1
             rs.Dispose()
         Catch
             Call WriteErrorLog(Err.Description, "cmdImportProductAttributes_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -135,7 +139,7 @@ Partial Public Class Form1
             product_rs = Loaddatatable("Select isNull(max(ModifiedDateTime),'01/01/1900') as MaxTime from ProductPacksLinking", GBranch_Sqlstring)
             If product_rs.Rows.Count > 0 Then UpdatedDateTime = product_rs.Rows(0)(0)
             product_rs.Dispose()
-            product_rs = Loaddatatable("Select ProductPackID,MainProductCode,PackTypeID,Noofunits,PackSize,Is_Deleted,PackBarcode,'0001' as CreatedBy,CreatedDateTime,'0001' as ModifiedBy,ModifiedDateTime from ProductPacksLinking where ModifiedDateTime>'" & FormatDateAlongTime(UpdatedDateTime) & "'  order by ModifiedDateTime", GHO_Sqlstring)
+            product_rs = Loaddatatable("Select ProductPackID,MainProductCode,PackTypeID,Noofunits,PackSize,Is_Deleted,PackBarcode,'0001' as CreatedBy,CreatedDateTime,'0001' as ModifiedBy,ModifiedDateTime from ProductPacksLinking where ModifiedDateTime>='" & FormatDateAlongTime(UpdatedDateTime) & "'  order by ModifiedDateTime", GHO_Sqlstring)
             For i = 0 To product_rs.Rows.Count - 1
                 rs1 = Loaddatatable("Select * from ProductPacksLinking where ProductPackID=" & product_rs.Rows(i)("ProductPackID"), GBranch_Sqlstring)
                 If rs1.Rows.Count > 0 Then
@@ -150,6 +154,7 @@ Partial Public Class Form1
 
         Catch
             Call WriteErrorLog(Err.Description, "cmdImportProductAttributes1_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub

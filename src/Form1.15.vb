@@ -32,30 +32,30 @@ Partial Public Class Form1
                 Dim com As SqlCommand = New SqlCommand("T_Purchase_Orders", sqlConn_HO)
                 com.CommandType = CommandType.StoredProcedure
 
-                com.Parameters.Add(New SqlParameter("@PUR_ORDER_CODE", SqlDbType.VarChar, 200)).Value = FixQuotes(GetStringValue(row("PUR_ORDER_CODE")))
+                com.Parameters.Add(New SqlParameter("@PUR_ORDER_CODE", SqlDbType.VarChar, 200)).Value = GetStringValue(row("PUR_ORDER_CODE"))
                 com.Parameters.Add(New SqlParameter("@ORDER_DATE", SqlDbType.DateTime)).Value = row("ORDER_DATE")
                 com.Parameters.Add(New SqlParameter("@DELIVERY_DATE", SqlDbType.DateTime)).Value = row("DELIVERY_DATE")
-                com.Parameters.Add(New SqlParameter("@NOTES", SqlDbType.VarChar, 200)).Value = FixQuotes(GetStringValue(row("NOTES")))
-                com.Parameters.Add(New SqlParameter("@SUPPLIER_CODE", SqlDbType.VarChar, 200)).Value = FixQuotes(GetStringValue(row("SUPPLIER_CODE")))
-                com.Parameters.Add(New SqlParameter("@IS_DELETED", SqlDbType.Char, 1)).Value = FixQuotes(GetStringValue(row("IS_DELETED")))
-                com.Parameters.Add(New SqlParameter("@DELETED_BY", SqlDbType.VarChar, 1)).Value = "0001"
+                com.Parameters.Add(New SqlParameter("@NOTES", SqlDbType.VarChar, 200)).Value = GetStringValue(row("NOTES"))
+                com.Parameters.Add(New SqlParameter("@SUPPLIER_CODE", SqlDbType.VarChar, 200)).Value = GetStringValue(row("SUPPLIER_CODE"))
+                com.Parameters.Add(New SqlParameter("@IS_DELETED", SqlDbType.Char, 1)).Value = GetStringValue(row("IS_DELETED"))
+                com.Parameters.Add(New SqlParameter("@DELETED_BY", SqlDbType.VarChar, 10)).Value = "0001"
 
-                com.Parameters.Add(New SqlParameter("@STATUS", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("STATUS")))
-                com.Parameters.Add(New SqlParameter("@FINISH_FLAG", SqlDbType.Char, 1)).Value = FixQuotes(GetStringValue(row("FINISH_FLAG")))
-                com.Parameters.Add(New SqlParameter("@BRANCHCODE", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("BRANCHCODE")))
-                com.Parameters.Add(New SqlParameter("@CREATEDBY", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("CREATEDBY")))
+                com.Parameters.Add(New SqlParameter("@STATUS", SqlDbType.VarChar, 50)).Value = GetStringValue(row("STATUS"))
+                com.Parameters.Add(New SqlParameter("@FINISH_FLAG", SqlDbType.Char, 1)).Value = GetStringValue(row("FINISH_FLAG"))
+                com.Parameters.Add(New SqlParameter("@BRANCHCODE", SqlDbType.VarChar, 50)).Value = GetStringValue(row("BRANCHCODE"))
+                com.Parameters.Add(New SqlParameter("@CREATEDBY", SqlDbType.VarChar, 50)).Value = GetStringValue(row("CREATEDBY"))
                 com.Parameters.Add(New SqlParameter("@CREATEDDATETIME", SqlDbType.DateTime)).Value = row("CREATEDDATETIME")
-                com.Parameters.Add(New SqlParameter("@MODIFIEDBY", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("MODIFIEDBY")))
+                com.Parameters.Add(New SqlParameter("@MODIFIEDBY", SqlDbType.VarChar, 50)).Value = GetStringValue(row("MODIFIEDBY"))
                 com.Parameters.Add(New SqlParameter("@MODIFIEDDATETIME", SqlDbType.DateTime)).Value = row("MODIFIEDDATETIME")
-                com.Parameters.Add(New SqlParameter("@CurrencyType", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("CurrencyType")))
-                com.Parameters.Add(New SqlParameter("@ExchangeRate", SqlDbType.Float)).Value = FixQuotes(GetDecimalValue(row("ExchangeRate")))
+                com.Parameters.Add(New SqlParameter("@CurrencyType", SqlDbType.VarChar, 50)).Value = GetStringValue(row("CurrencyType"))
+                com.Parameters.Add(New SqlParameter("@ExchangeRate", SqlDbType.Float)).Value = GetDecimalValue(row("ExchangeRate"))
                 com.Parameters.Add(New SqlParameter("@OrderUploadedAt", SqlDbType.DateTime)).Value = row("OrderUploadedAt")
                 com.Parameters.Add(New SqlParameter("@BranchPurchase_FromHO", SqlDbType.Bit)).Value = GetBitValue(row("BranchPurchase_FromHO"))
                 com.Parameters.Add(New SqlParameter("@TotalEx_VAT", SqlDbType.Money)).Value = GetDecimalValue(row("TotalEx_VAT"))
                 com.Parameters.Add(New SqlParameter("@Total_VAT", SqlDbType.Money)).Value = GetDecimalValue(row("Total_VAT"))
                 com.Parameters.Add(New SqlParameter("@TotalInc_VAT", SqlDbType.Money)).Value = GetDecimalValue(row("TotalInc_VAT"))
-                com.Parameters.Add(New SqlParameter("@Supp_InvoiceRef", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("Supp_InvoiceRef")))
-                com.Parameters.Add(New SqlParameter("@Br_Code", SqlDbType.VarChar, 10)).Value = FixQuotes(GetStringValue(row("Br_Code")))
+                com.Parameters.Add(New SqlParameter("@Supp_InvoiceRef", SqlDbType.VarChar, 50)).Value = GetStringValue(row("Supp_InvoiceRef"))
+                com.Parameters.Add(New SqlParameter("@Br_Code", SqlDbType.VarChar, 10)).Value = GetStringValue(row("Br_Code"))
 
                 com.Parameters.Add(New SqlParameter("@error", SqlDbType.VarChar, 500)).Direction = ParameterDirection.Output
 
@@ -86,10 +86,10 @@ Partial Public Class Form1
                 Dim com As SqlCommand = New SqlCommand("T_PurchaseOrderDtls", sqlConn_HO)
                 com.CommandType = CommandType.StoredProcedure
 
-                com.Parameters.Add(New SqlParameter("@PUR_ORDER_CODE", SqlDbType.VarChar, 200)).Value = FixQuotes(GetStringValue(row("PUR_ORDER_CODE")))
-                com.Parameters.Add(New SqlParameter("@CentralProductCode", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("CentralProductCode")))
-                com.Parameters.Add(New SqlParameter("@SUPP_PROD_CODE", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("SUPP_PROD_CODE")))
-                com.Parameters.Add(New SqlParameter("@Notes", SqlDbType.VarChar, 250)).Value = FixQuotes(GetStringValue(row("Notes")))
+                com.Parameters.Add(New SqlParameter("@PUR_ORDER_CODE", SqlDbType.VarChar, 200)).Value = GetStringValue(row("PUR_ORDER_CODE"))
+                com.Parameters.Add(New SqlParameter("@CentralProductCode", SqlDbType.VarChar, 50)).Value = GetStringValue(row("CentralProductCode"))
+                com.Parameters.Add(New SqlParameter("@SUPP_PROD_CODE", SqlDbType.VarChar, 50)).Value = GetStringValue(row("SUPP_PROD_CODE"))
+                com.Parameters.Add(New SqlParameter("@Notes", SqlDbType.VarChar, 250)).Value = GetStringValue(row("Notes"))
                 com.Parameters.Add(New SqlParameter("@COST_PER_UOP", SqlDbType.Money)).Value = GetDecimalValue(row("COST_PER_UOP"))
                 com.Parameters.Add(New SqlParameter("@QTY_IN_UOP", SqlDbType.Float)).Value = GetDecimalValue(row("QTY_IN_UOP"))
                 com.Parameters.Add(New SqlParameter("@TOTAL_COST", SqlDbType.Money)).Value = GetDecimalValue(row("TOTAL_COST"))
@@ -120,6 +120,7 @@ Partial Public Class Form1
             ' Any exception ends both loops at once. Rows already marked stay marked, and the rest
             ' are picked up on the next click.
             WriteErrorLog(Err.Description, "cmdExportPOS_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
         End Try
@@ -132,11 +133,10 @@ Partial Public Class Form1
             Me.Enabled = False
             OpenSQLConnection()
             Dim dt As DataTable
-            ' Only unsent GRN rows whose ObsatiaOrderRef starts with this branch's code before the
-            ' first '/' are fetched, so "B01/123" belongs to branch "B01". Every unsent ref must
-            ' contain a '/': without one, LEFT is given a length of -1 and SQL Server rejects the
-            ' whole query.
-            dt = Loaddatatable("Select * from TextproGRN where isNull(Transferred,0)=0 and  LEFT(ObsatiaOrderRef, CHARINDEX('/', ObsatiaOrderRef) - 1)='" & FixQuotes(gBranchCode) & "' Order by DownloadDateTime", GHO_Sqlstring)
+            ' Only unsent GRN rows whose ObsatiaOrderRef starts with this branch's code and the
+            ' first '/' are fetched, so "B01/123" belongs to branch "B01". A ref without a '/'
+            ' gives LEFT a length of 0 and belongs to no branch.
+            dt = Loaddatatable("Select * from TextproGRN where isNull(Transferred,0)=0 and  LEFT(ObsatiaOrderRef, CHARINDEX('/', ObsatiaOrderRef))='" & FixQuotes(gBranchCode) & "/' Order by DownloadDateTime", GHO_Sqlstring)
 
             'get ref
             Dim row As DataRow
@@ -159,9 +159,9 @@ Partial Public Class Form1
 
                 com.Parameters.Add(New SqlParameter("@poref", SqlDbType.VarChar, 20)).Value = row("ObsatiaOrderRef")
                 com.Parameters.Add(New SqlParameter("@DownloadRef", SqlDbType.Int)).Value = RowId
-                com.Parameters.Add(New SqlParameter("@ProductCode", SqlDbType.VarChar, 50)).Value = FixQuotes(GetStringValue(row("ProductCode")))
+                com.Parameters.Add(New SqlParameter("@ProductCode", SqlDbType.VarChar, 50)).Value = GetStringValue(row("ProductCode"))
                 com.Parameters.Add(New SqlParameter("@quantitydespatched", SqlDbType.Float)).Value = GetDecimalValue(row("quantityDespatched"))
-                com.Parameters.Add(New SqlParameter("@Complete", SqlDbType.VarChar, 1)).Value = FixQuotes(GetStringValue(row("Complete")))
+                com.Parameters.Add(New SqlParameter("@Complete", SqlDbType.VarChar, 1)).Value = GetStringValue(row("Complete"))
                 ' The value passes through CDate, so a null DownloadDateTime raises an error and
                 ' stops the import.
                 com.Parameters.Add(New SqlParameter("@DownloadDateTime", SqlDbType.DateTime)).Value = CDate(row("DownloadDateTime"))
@@ -184,6 +184,7 @@ Partial Public Class Form1
             Me.Enabled = True
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdImportGRNS_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
         End Try
@@ -208,9 +209,10 @@ Partial Public Class Form1
                 MaxTime = rs.Fields(0).Value
             End If
             rs.Close()
-            ' The strict '>' skips head office rows stamped exactly at MaxTime. Rows with a null
-            ' ModifiedDateTime never pass the filter and are never imported.
-            DataReader = GetValues_sql("Select Supplier_Code,Supplier_Name,isNull(AddressLine1,'') as AddressLine1,isNull(Town,'') as Town,isNull(County,'') as County,isNull(PostCode,'') as PostCode,isNull(Supplier_Description,'') as Supplier_Description,isNull(LeadTime,'') as LeadTime,isNull(Condition_Of_Purchase,'') as Condition_Of_Purchase,isNull(PopUpNotes,'') as PopUpNotes,isNull(Mobile,'') as Mobile,isNull(PhoneNumber1,'') as PhoneNumber1,isNull(PhoneNumber2,'') as PhoneNumber2,isNull(Fax,'') as Fax,isNull(ContactPerson,'') as ContactPerson,isNull(Email,'') as Email,'0001' as CreatedBy,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,'0001' as ModifiedBy,isnull(ModifiedDateTime,'01/01/1900') as ModifiedDateTime,Is_Deleted,isNull(Country,'') as Country,isNull(BankName,'') as BankName,isNull(SortCode,'') as SortCode,isNull(AccountNumber,'') as AccountNumber,isNull(CreditLimit,0) as CreditLimit,isNull(AddressLine2,'') as AddressLine2 from Supplier_Details where ModifiedDateTime>'" & FormatDateAlongTime(MaxTime) & "'  order by ModifiedDateTime", sqlConn_HO)
+            ' The '>=' takes again head office rows stamped exactly at MaxTime, so rows sharing it
+            ' that a stopped run left out still come. Rows with a null ModifiedDateTime never pass
+            ' the filter and are never imported.
+            DataReader = GetValues_sql("Select Supplier_Code,Supplier_Name,isNull(AddressLine1,'') as AddressLine1,isNull(Town,'') as Town,isNull(County,'') as County,isNull(PostCode,'') as PostCode,isNull(Supplier_Description,'') as Supplier_Description,isNull(LeadTime,'') as LeadTime,isNull(Condition_Of_Purchase,'') as Condition_Of_Purchase,isNull(PopUpNotes,'') as PopUpNotes,isNull(Mobile,'') as Mobile,isNull(PhoneNumber1,'') as PhoneNumber1,isNull(PhoneNumber2,'') as PhoneNumber2,isNull(Fax,'') as Fax,isNull(ContactPerson,'') as ContactPerson,isNull(Email,'') as Email,'0001' as CreatedBy,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,'0001' as ModifiedBy,isnull(ModifiedDateTime,'01/01/1900') as ModifiedDateTime,Is_Deleted,isNull(Country,'') as Country,isNull(BankName,'') as BankName,isNull(SortCode,'') as SortCode,isNull(AccountNumber,'') as AccountNumber,isNull(CreditLimit,0) as CreditLimit,isNull(AddressLine2,'') as AddressLine2 from Supplier_Details where ModifiedDateTime>='" & FormatDateAlongTime(MaxTime) & "'  order by ModifiedDateTime", sqlConn_HO)
 
             ' The reader stays open on the head office connection while each upsert runs on the
             ' branch connection. A second command on the reader's own connection would need MARS.
@@ -229,6 +231,7 @@ Partial Public Class Form1
             ' comes before the first row, it is still empty.
             WriteErrorLog(SqlText, "cmdImportSuppliers_Click")
             WriteErrorLog(Err.Description, "cmdImportSuppliers_Click")
+            CloseSQLConnection()
             Me.Enabled = True
             Return
         End Try

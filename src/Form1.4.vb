@@ -68,6 +68,7 @@ Partial Public Class Form1
             Call CloseSQLConnection()
         Catch ex As Exception
             Call WriteErrorLog(Err.Description, "cmdImportVAT_Click")
+            Call CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -126,11 +127,12 @@ Partial Public Class Form1
                 dtd = CDate(rs.Fields(0).Value)
             End If
             rs.Close()
-            ' Only rows strictly newer than the cutoff are fetched, so a row whose time equals the
-            ' cutoff is not sent again. Rows with a NULL ModifiedDateTime never match and are
-            ' never copied. Ordering by ModifiedDateTime applies rows oldest first.
+            ' Rows from the cutoff on are fetched, so rows sharing the cutoff's time that a run
+            ' stopped before are copied too; those already here are written again. Rows with a
+            ' NULL ModifiedDateTime never match and are never copied. Ordering by
+            ' ModifiedDateTime applies rows oldest first.
             ' CreatedDateTime is defaulted because CDate fails on DBNull.
-            rsMain = GetValues_sql("Select Category_Id1,Category_Name1,isNull(Description1,'') as Description1,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime,Is_Deleted,IsProduct,100 as MaxDiscount from Product_Categories_Level1 where ModifiedDateTime>'" & FormatDateAlongTime(dtd) & "'  order by ModifiedDateTime", sqlConn_HO)
+            rsMain = GetValues_sql("Select Category_Id1,Category_Name1,isNull(Description1,'') as Description1,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime,Is_Deleted,IsProduct,100 as MaxDiscount from Product_Categories_Level1 where ModifiedDateTime>='" & FormatDateAlongTime(dtd) & "'  order by ModifiedDateTime", sqlConn_HO)
             Do While rsMain.Read
                 ' MaxDiscount is always 100, taken from the query constant.
                 Call ExecuteProcedure("AddOrUpdateCategory", rsMain.Item("Category_Id1"), CStr(rsMain.Item("Category_Name1")), CStr(rsMain.Item("Description1")), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), "0001", FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(rsMain.Item("Is_Deleted")), IIf(rsMain.Item("IsProduct") = True, 1, 0), rsMain.Item("MaxDiscount"), CStr(gBranchCode))
@@ -140,6 +142,7 @@ Partial Public Class Form1
             Call CloseSQLConnection()
         Catch ex As Exception
             Call WriteErrorLog(Err.Description, "CmdCategories_Click")
+            Call CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -164,7 +167,7 @@ Partial Public Class Form1
                 dtd = CDate(rs.Fields(0).Value)
             End If
             rs.Close()
-            rsMain = GetValues_sql("Select Category_Id2,Category_Name2,isNull(Description2,'') as Description2,Category_ID1,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime,Is_Deleted from SubCategories where ModifiedDateTime>'" & FormatDateAlongTime(dtd) & "'  order by ModifiedDateTime", sqlConn_HO)
+            rsMain = GetValues_sql("Select Category_Id2,Category_Name2,isNull(Description2,'') as Description2,Category_ID1,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime,Is_Deleted from SubCategories where ModifiedDateTime>='" & FormatDateAlongTime(dtd) & "'  order by ModifiedDateTime", sqlConn_HO)
             Do While rsMain.Read
                 ' This procedure takes nine arguments with a single "0001". Keep this order in
                 ' step with AddOrUpdate_SubCategory.
@@ -201,7 +204,7 @@ Partial Public Class Form1
             rs.Close()
             ' Brands come from Product_Categories_Level2, using the same incremental cutoff as
             ' categories.
-            rsMain = GetValues_sql("Select Category_Id2,Category_Name2,isNull(Description2,'') as Description2,Category_ID1,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime,Is_Deleted from Product_Categories_Level2 where ModifiedDateTime>'" & FormatDateAlongTime(dtd) & "'  order by ModifiedDateTime", sqlConn_HO)
+            rsMain = GetValues_sql("Select Category_Id2,Category_Name2,isNull(Description2,'') as Description2,Category_ID1,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime,Is_Deleted from Product_Categories_Level2 where ModifiedDateTime>='" & FormatDateAlongTime(dtd) & "'  order by ModifiedDateTime", sqlConn_HO)
             Do While rsMain.Read
                 Call ExecuteProcedure("AddOrUpdate_Brand", rsMain.Item("Category_Id2"), CStr(rsMain.Item("Category_Name2")), CStr(rsMain.Item("Description2")), rsMain.Item("Category_Id1"), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(rsMain.Item("Is_Deleted")), CStr(gBranchCode))
 

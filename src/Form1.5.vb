@@ -31,9 +31,12 @@ Partial Public Class Form1
                 Dim dtCount As DataTable
                 dtCount = modIntegrator.Loaddatatable("Select count(*) from Product_Master where ModifiedDateTime>='" & modIntegrator.FormatDateAlongTime(FromDate) & "'", GHO_Sqlstring)
                 Dim TCount As Integer = Convert.ToInt32(modIntegrator.GetDecimalValue(dtCount.Rows(0)(0)))
+                ' A page starts with every row in FromDate's minute, already copied or not, and takes
+                ' 500 after them, so a page always moves on however many rows share one time.
+                Dim TSame As Integer = ExecuteScalarWithParameters("Select count(*) from Product_Master where ModifiedDateTime>=@p0 and ModifiedDateTime<@p1", sqlConn_HO, CDate(modIntegrator.FormatDateAlongTime(FromDate)), CDate(modIntegrator.FormatDateAlongTime(FromDate)).AddMinutes(1))
                 Dim dtProductMaster As DataTable
 
-                dtProductMaster = modIntegrator.Loaddatatable("Select " & IIf(TCount > 500, " Top 500 ", "") & "  Central_Product_Code,Product_Name,Product_Description,Category_ID1," & _
+                dtProductMaster = modIntegrator.Loaddatatable("Select " & IIf(TCount > 500 + TSame, " Top " & (500 + TSame) & " ", "") & "  Central_Product_Code,Product_Name,Product_Description,Category_ID1," & _
                                                               "Category_ID2,isnull(Cost_Price,0) as Cost_Price,isnull(Stock_Max_Level,0) as Stock_Max_Level,isnull(ReOrder_Level,0) as ReOrder_Level," & _
                                                               "isnull(Catalogue_PageNumber,'') as Catalogue_PageNumber,isnull(Catalogue_Description,'') as Catalogue_Description," & _
                                                               "UnitOfSale,NonStockableItem,NotToReOrdered,isnull(PopUpNotes,'') as PopUpNotes,Is_Deleted,isnull(CreatedDateTime,'01/01/1900') " & _
@@ -65,7 +68,7 @@ Partial Public Class Form1
                                                                existingRow("Vat_Percentage") & "," & existingRow("Weight") & ",'" & modIntegrator.FixQuotes(existingRow("Dimension")) & "','" & modIntegrator.FixQuotes(existingRow("MainProductCode")) & "','" & modIntegrator.FixQuotes(existingRow("Fitting")) & "','" & modIntegrator.FixQuotes(existingRow("ProductSize")) & "','" & modIntegrator.FixQuotes(existingRow("ProductColor")) & "','" & modIntegrator.FixQuotes(existingRow("MainProductDescription")) & "'," & ProdSubCat & ",'" & existingRow("BranchCode") & "','" & existingRow("CreatedBy") & "','" & existingRow("ModifiedBy") & "'," & _
                                                                existingRow("SizeID") & "," & existingRow("ColorID") & ",'" & modIntegrator.FixQuotes(existingRow("SupplierStyle")) & "'," & existingRow("SeasonID") & "," & existingRow("SizeScaleID") & "", sqlConn)
                     rsTemp.Open("Select Prod_Image from Product_Master where MainProductCode='" & modIntegrator.FixQuotes(existingRow("MainProductCode")) & "'", conn_HO, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-                    If Not IsDBNull(rsTemp.Fields("Prod_Image").Value) Then
+                    If Not rsTemp.EOF AndAlso Not IsDBNull(rsTemp.Fields("Prod_Image").Value) Then
                         rsUpdate = modIntegrator.FetchRs("Select Prod_Image from Product_master where MainProductCode='" & modIntegrator.FixQuotes(existingRow("MainProductCode")) & "'")
                         If Not rsUpdate.EOF Then
                             rsUpdate.Fields("Prod_Image").Value = CType(rsTemp.Fields("Prod_Image").Value, Byte())
@@ -77,7 +80,7 @@ Partial Public Class Form1
 
                 Next
                 dtProductMaster.Dispose()
-                If TCount / 500 > 1 Then
+                If TCount > 500 + TSame Then
                     LoadProductsOnly()
                 End If
 
@@ -140,9 +143,9 @@ Partial Public Class Form1
                 Next
                 dtProductMaster.Dispose()
             Catch ex As Exception
-                If Err.Number = -2147217887 Then
-                    Call LoadMissingProduct(WarehouseCode)
+                If Err.Number = -2147217887 AndAlso LoadMissingProduct(WarehouseCode) Then
                     ImportPricewithstock()
+                    Exit Sub
                 End If
 
                 WriteErrorLog(strCmd, "prices")

@@ -59,9 +59,9 @@ Partial Public Class Form1
 
         Catch ex As Exception
 
-            If Err.Number = -2147217887 Then
-                LoadMissingProduct(ProductCode)
+            If Err.Number = -2147217887 AndAlso LoadMissingProduct(ProductCode) Then
                 cmdImportPrices_Click(Me, e)
+                Exit Sub
             End If
             WriteErrorLog(ErrStr, "prices")
             WriteErrorLog(Err.Description & " At " & ProductCode, "cmdImportPrices_Click")
@@ -73,7 +73,10 @@ Partial Public Class Form1
         Me.Enabled = True
     End Sub
 
-    Private Sub LoadMissingProduct(ByVal ProductCode As String)
+    ''' <summary>
+    ''' True when the product was written to the branch, so that a caller retries only then.
+    ''' </summary>
+    Private Function LoadMissingProduct(ByVal ProductCode As String) As Boolean
         OpenSQLConnection()
         Dim CurCode As String = ProductCode
         Me.Enabled = False
@@ -88,10 +91,10 @@ Partial Public Class Form1
             dr = GetValues_sql("Select Central_Product_Code,Product_Name,Product_Description,Category_ID1,Category_ID2,isnull(Cost_Price,0) as Cost_Price,isnull(Stock_Max_Level,0) as Stock_Max_Level,isnull(ReOrder_Level,0) as ReOrder_Level,isnull(Catalogue_PageNumber,'') as Catalogue_PageNumber,isnull(Catalogue_Description,'') as Catalogue_Description,UnitOfSale,NonStockableItem,NotToReOrdered,isnull(PopUpNotes,'') as PopUpNotes,Is_Deleted,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,  ModifiedDateTime,Vat_Percentage,isnull(Weight,'') as weight,isnull(Dimension,'') as Dimension,isNull(MainProductCode,'') as MainProductCode,isnull(Fitting,'') as Fitting,isnull(ProductSize,'') as ProductSize,isnull(ProductColor,'') as ProductColor,isnull(MainProductDescription,'') as MainProductDescription,isnull(SubCategoryID,0) as  SubCategoryID,'" & gBranchCode & "' as BranchCode,'0001' as CreatedBy,'0001' as ModifiedBy,SizeID,ColorID,SupplierStyle,SeasonID,SizeScaleID,isNull(Prod_Image,'') as prod_image from Product_Master where Central_Product_Code='" & FixQuotes(ProductCode) & "'", sqlConn_HO)
             While dr.Read
                 CurCode = dr.Item("Central_Product_Code")
-                ExcuteQry_SqlConn_Scalar("Sp_Add_ModifyProduct '" & FixQuotes(dr.Item("Central_Product_Code")) & "','" & FixQuotes(dr.Item("Product_Name")) & "','" & FixQuotes(dr.Item("Product_Description")) & "'," & dr.Item("Category_ID1") & "," & dr.Item("Category_ID2") & "," & dr.Item("Cost_Price") & "," & dr.Item("Stock_Max_Level") & "," & dr.Item("ReOrder_Level") & ",'" & FixQuotes(dr.Item("Catalogue_PageNumber")) & "','" & FixQuotes(dr.Item("Catalogue_Description")) & "'," & dr.Item("UnitOfSale") & ",'" & dr.Item("NonStockableItem") & "','" & dr.Item("NotToReOrdered") & "','" & FixQuotes(dr.Item("PopUpNotes")) & "','" & dr.Item("Is_Deleted") & "','" & FormatDateAlongTime(dr.Item("CreatedDateTime")) & "','" & FormatDateAlongTime(dr.Item("ModifiedDateTime")) & "'," & dr.Item("Vat_Percentage") & "," & dr.Item("Weight") & ",'" & FixQuotes(dr.Item("Dimension")) & "','" & FixQuotes(dr.Item("MainProductCode")) & "','" & FixQuotes(dr.Item("Fitting")) & "','" & FixQuotes(dr.Item("ProductSize")) & "','" & FixQuotes(dr.Item("ProductColor")) & "','" & FixQuotes(dr.Item("MainProductDescription")) & "'," & dr.Item("SubCategoryID") & ",'" & dr.Item("BranchCode") & "','" & dr.Item("CreatedBy") & "','" & dr.Item("ModifiedBy") & "'," & dr.Item("SizeID") & "," & dr.Item("ColorID") & ",'" & FixQuotes(dr.Item("SupplierStyle")) & "'," & dr.Item("SeasonID") & "," & dr.Item("SizeScaleID"), sqlConn)
+                LoadMissingProduct = ExcuteQry_SqlConn_Scalar("Sp_Add_ModifyProduct '" & FixQuotes(dr.Item("Central_Product_Code")) & "','" & FixQuotes(dr.Item("Product_Name")) & "','" & FixQuotes(dr.Item("Product_Description")) & "'," & dr.Item("Category_ID1") & "," & dr.Item("Category_ID2") & "," & dr.Item("Cost_Price") & "," & dr.Item("Stock_Max_Level") & "," & dr.Item("ReOrder_Level") & ",'" & FixQuotes(dr.Item("Catalogue_PageNumber")) & "','" & FixQuotes(dr.Item("Catalogue_Description")) & "'," & dr.Item("UnitOfSale") & ",'" & dr.Item("NonStockableItem") & "','" & dr.Item("NotToReOrdered") & "','" & FixQuotes(dr.Item("PopUpNotes")) & "','" & dr.Item("Is_Deleted") & "','" & FormatDateAlongTime(dr.Item("CreatedDateTime")) & "','" & FormatDateAlongTime(dr.Item("ModifiedDateTime")) & "'," & dr.Item("Vat_Percentage") & "," & dr.Item("Weight") & ",'" & FixQuotes(dr.Item("Dimension")) & "','" & FixQuotes(dr.Item("MainProductCode")) & "','" & FixQuotes(dr.Item("Fitting")) & "','" & FixQuotes(dr.Item("ProductSize")) & "','" & FixQuotes(dr.Item("ProductColor")) & "','" & FixQuotes(dr.Item("MainProductDescription")) & "'," & dr.Item("SubCategoryID") & ",'" & dr.Item("BranchCode") & "','" & dr.Item("CreatedBy") & "','" & dr.Item("ModifiedBy") & "'," & dr.Item("SizeID") & "," & dr.Item("ColorID") & ",'" & FixQuotes(dr.Item("SupplierStyle")) & "'," & dr.Item("SeasonID") & "," & dr.Item("SizeScaleID"), sqlConn)
 
                 rsImage.Open("Select Prod_Image from Product_Master where MainProductCode='" & FixQuotes(dr.Item("MainProductCode")) & "'", conn_HO, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-                If Not IsDBNull(rsImage.Fields("Prod_Image").Value) Then
+                If Not rsImage.EOF AndAlso Not IsDBNull(rsImage.Fields("Prod_Image").Value) Then
                     rs1 = FetchRs("Select Prod_Image from Product_master where MainProductCode='" & FixQuotes(dr.Item("MainProductCode")) & "'")
                     If rs1.EOF = False Then
                         rs1.Fields("Prod_Image").Value = CType(rsImage.Fields("Prod_Image").Value, Byte())
@@ -107,11 +110,12 @@ Partial Public Class Form1
         Catch ex As Exception
 
             WriteErrorLog(Err.Description & " At " & CurCode, "LoadMissingProduct")
+            CloseSQLConnection()
             Me.Enabled = True
-            Exit Sub
+            Exit Function
         End Try
         Me.Enabled = True
-    End Sub
+    End Function
 
     Private Sub LoadBarcodesIncSuppliers()
         OpenSQLConnection()
@@ -142,7 +146,7 @@ Partial Public Class Form1
             strSql = "Select Product_Supplier_Id,CentralProductCode,isNull(Supplier_Product_Code,'') as Supplier_Product_Code,isNull(Is_Deleted,0) as Is_Deleted,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime, ModifiedDateTime" & _
             ",IsNull(Supplier_Code,'') as Supplier_Code,IsNull(Supplier_Description,'') as Supplier_Description,IsNull(Purchase_Price,0) as Purchase_Price,IsNull(Recommended_RetailPrice,0) as Recommended_RetailPrice,IsNull(Unit_Of_Purchase,0) as Unit_Of_Purchase" & _
             ",IsNull(Unit_Of_Sale_Equivalent,0) as Unit_Of_Sale_Equivalent,IsNull(Suppliers_Catalogue_PageNumber,'') as Suppliers_Catalogue_PageNumber,IsNull(Availabilty_Indicator,'') as Availabilty_Indicator,IsNull(LeadTime,'') as LeadTime,IsNull(Vat_Percentage,0) as Vat_Percentage " & _
-            " from Product_Supplier_BarCodes where ModifiedDateTime>'" & FormatDateAlongTime(dtModifiedDt) & "' order by ModifiedDateTime"
+            " from Product_Supplier_BarCodes where ModifiedDateTime>='" & FormatDateAlongTime(dtModifiedDt) & "' order by ModifiedDateTime"
 
             dtTmp = Loaddatatable(strSql, GHO_Sqlstring)
 
@@ -155,8 +159,7 @@ Partial Public Class Form1
             Call dtTmp.Dispose()
 
         Catch ex As Exception
-            If Err.Number = -2147217887 Then    'missing product code so insert that
-                LoadMissingProduct(CurCode)
+            If Err.Number = -2147217887 AndAlso LoadMissingProduct(CurCode) Then    'missing product code so insert that
                 LoadBarcodesIncSuppliers()
             Else
                 WriteErrorLog(Err.Description & " At " & CurCode, "cmdImportBarcodes_Click")

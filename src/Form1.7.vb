@@ -50,9 +50,9 @@ Partial Public Class Form1
             dtBarcodes.Dispose()
 
         Catch ex As Exception
-            If Err.Number = -2147217887 Then
-                LoadMissingProduct(CentralCode)
+            If Err.Number = -2147217887 AndAlso LoadMissingProduct(CentralCode) Then
                 LoadBarcodesOnly()
+                Exit Sub
             End If
             WriteErrorLog(strBarcodes, "cmdImportBarcodes_Click")
             WriteErrorLog(Err.Description & " At " & CentralCode, "cmdImportBarcodes_Click")
@@ -154,7 +154,7 @@ Partial Public Class Form1
                             Value = FormatDateAlongTime(CDate(Value))
                         End If
 
-                        rsTemp.Fields(i).Value = FixQuotes(Value)
+                        rsTemp.Fields(i).Value = Value
                     Next
 
                     rsTemp.Fields("CreatedBy").Value = "0001"
@@ -165,6 +165,7 @@ Partial Public Class Form1
 
             Catch ex As Exception
                 WriteErrorLog(Err.Description, "cmdFamilyGroupMaster_Click")
+                xmlR.Close()
                 Me.Enabled = True
                 Exit Sub
             End Try
@@ -258,7 +259,7 @@ Partial Public Class Form1
                             Value = FormatDateAlongTime(CDate(Value))
                         End If
 
-                        rsTemp.Fields(i).Value = FixQuotes(Value)
+                        rsTemp.Fields(i).Value = Value
                     Next
 
                     rsTemp.Fields("CreatedBy").Value = "0001"
@@ -269,6 +270,7 @@ Partial Public Class Form1
 
             Catch ex As Exception
                 WriteErrorLog(Err.Description, "cmdFamilyGroupDetail_Click")
+                xmlR.Close()
                 Me.Enabled = True
                 Exit Sub
             End Try
@@ -305,14 +307,18 @@ Partial Public Class Form1
             WriteErrorLog(strText, "testpromo")
 
             WriteErrorLog(Err.Description, "cmdPromotionsMaster_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
         End Try
 
         conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & nTableLinkID)
-        ExcuteQry_SqlConn_Scalar("Delete from Promotions_Detail where Promotion_MasterID not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Master')", sqlConn)
-        ExcuteQry_SqlConn_Scalar("Delete from Promotions_Master where Promotion_Id not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Master')", sqlConn)
+        ' The list holds the IDs head office still has; with no list imported nothing is removed.
+        If ExecuteScalarWithParameters("Select count(*) from DeletedTableIDS where TableName=@p0", sqlConn, "Promotions Master") > 0 Then
+            ExcuteQry_SqlConn_Scalar("Delete from Promotions_Detail where Promotion_MasterID not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Master')", sqlConn)
+            ExcuteQry_SqlConn_Scalar("Delete from Promotions_Master where Promotion_Id not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Master')", sqlConn)
+        End If
         ExcuteQry_SqlConn_Scalar("Delete  from DeletedTableIDS where  TableName='Promotions Master'", sqlConn)
 
         CloseSQLConnection()

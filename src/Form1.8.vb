@@ -40,12 +40,16 @@ Partial Public Class Form1
             reader.Close()
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdPromtionsDetails_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
         End Try
         conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & ID)
-        conn.Execute("Delete from Promotions_Detail where Promotion_DetailID not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Detail')")
+        ' The list holds the IDs head office still has; with no list imported nothing is removed.
+        If ExecuteScalarWithParameters("Select count(*) from DeletedTableIDS where TableName=@p0", sqlConn, "Promotions Detail") > 0 Then
+            conn.Execute("Delete from Promotions_Detail where Promotion_DetailID not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Detail')")
+        End If
         ExcuteQry_SqlConn_Scalar("Delete  from DeletedTableIDS where  TableName='Promotions Detail'", sqlConn)
         Me.Enabled = True
         CloseSQLConnection()
@@ -94,6 +98,7 @@ Partial Public Class Form1
                 rs.Close()
             Catch ex As Exception
                 WriteErrorLog(Err.Description, "cmdImportedDeletedPromotionMasterIDS_Click")
+                XmlTextReader.Close()
                 Me.Enabled = True
                 Exit Sub
             End Try
@@ -149,6 +154,7 @@ Partial Public Class Form1
                 rs.Close()
             Catch ex As Exception
                 WriteErrorLog(Err.Description, "cmdImportedDeletedPromotionDetailIDS_Click")
+                XmlTextReader.Close()
                 Me.Enabled = True
                 Exit Sub
             End Try
@@ -174,6 +180,7 @@ Partial Public Class Form1
             reader.Close()
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdImportBranchesList_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub
@@ -187,7 +194,7 @@ Partial Public Class Form1
         OpenSQLConnection()
         OpenConnection()
 
-        Dim ID As Decimal = GetMaxID_Upload("Branches List")
+        Dim ID As Decimal = GetMaxID_Upload("Stock Transfer")
         Me.Enabled = False
 
         Try
@@ -212,6 +219,7 @@ Partial Public Class Form1
             reader.Close()
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdExportStockTransfer_Click")
+            CloseSQLConnection()
             UploadStarted = False
             Me.Enabled = True
             Exit Sub

@@ -26,6 +26,7 @@ Partial Public Class Form1
         OpenSQLConnection()
         Dim rs As SqlDataReader = GetValues_sql("Select Location_Code from Locations_Master where ShopFloor='Y'", sqlConn)
         If rs.HasRows = False Then
+            rs.Close() : CloseSQLConnection()
             MsgBox("The shop floor hasn't been set", MsgBoxStyle.Critical, Apptitle) : Exit Sub
         End If
         Dim toLocation As String
@@ -37,13 +38,16 @@ Partial Public Class Form1
         Dim MaxID As Decimal = GetMaxID_Upload("Stock In")
         Me.Enabled = False
         Dim newID As Decimal
+        Dim MovementCode As String
         Dim SqlQry As String
         Try
-            SqlQry = "Select ProductMovementCode,ProductMovementDetailID,Br_Code as FromLocation,CentralProductCode,Quantity,CostPrice,MovedDateTime,(Select sum(CostPrice) from ProductMovement_Dtl P where P.ProductMovementCode=ProductMovement_Dtl.ProductMovementCode) as TotalCostPrice from ProductMovement_Dtl where ExternalBranch=1 and ToLocation='" & gBranchCode & "' and (Transferred=0 or Transferred is Null)"
+            SqlQry = "Select ProductMovementCode,ProductMovementDetailID,Br_Code as FromLocation,CentralProductCode,Quantity,CostPrice,MovedDateTime,(Select sum(CostPrice) from ProductMovement_Dtl P where P.ProductMovementCode=ProductMovement_Dtl.ProductMovementCode) as TotalCostPrice from ProductMovement_Dtl where ExternalBranch=1 and ToLocation='" & gBranchCode & "' and (Transferred=0 or Transferred is Null) order by Br_Code,ProductMovementCode"
             rs = GetValues_sql(SqlQry, sqlConn_HO)
             If rs.HasRows Then
                 While rs.Read()
-                    If newID = 0 Then
+                    ' Each movement from a branch gets a stock in of its own.
+                    If newID = 0 Or MovementCode <> rs("ProductMovementCode") & "/" & rs("FromLocation") Then
+                        MovementCode = rs("ProductMovementCode") & "/" & rs("FromLocation")
                         newID = getMaxTableId("StockIn_Master", "StockIn_MasterID")
                         SqlQry = "insert into StockIn_Master (StockInStatus,StockIn_MasterID,StockIn_DateTime,CreatedDateTime,StockIn_TotalValue,StockIn_EnteredBy,StockIn_Received_From_Br_Code,Br_Code,BranchMovementCode) values ('Confirmed'," & newID & ",'" & FormatDateAlongTime(CDate(rs("MovedDateTime"))) & "','" & FormatDateAlongTime(Date.Now) & "',0,'0001','','" & gBranchCode & "','" & rs("ProductMovementCode") & "')"
                         ExcuteQry_SqlConn_Scalar(SqlQry, sqlConn)
@@ -57,6 +61,7 @@ Partial Public Class Form1
             CloseSQLConnection()
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdImportStockTransfer_Click")
+            CloseSQLConnection()
             UploadStarted = False : Me.Enabled = True : Exit Sub
         End Try
         Me.Enabled = True
@@ -67,7 +72,7 @@ Partial Public Class Form1
     Private Sub ImportStocks(ByVal BranchCode As String)
         Me.Enabled = False
         Dim Completed As Boolean = False
-        Dim MaxID As Decimal
+        Dim MaxID As Decimal = GetMaxID_Upload("Stock In")
         Dim fileExists As Boolean
 
         Dim reader As XmlTextReader
@@ -143,10 +148,12 @@ Partial Public Class Form1
                 rsStockInDtl.Update()
                 rsStockInDtl.Close()
             Catch
+                reader.Close()
                 WriteErrorLog(Err.Description, "cmdImportStockTransfer_Click") : Me.Enabled = True : Exit Sub
             End Try
         Loop
         reader.Close()
+        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & MaxID)
         Me.Enabled = True
     End Sub
 
@@ -202,6 +209,7 @@ Partial Public Class Form1
 
                 rs.Update() : rs.Close()
             Catch
+                reader.Close()
                 WriteErrorLog(Err.Description, "cmdDeletedFamilyGroupMaster_Click") : Me.Enabled = True : Exit Sub
             End Try
 
@@ -266,6 +274,7 @@ Partial Public Class Form1
 
                 rs.Update() : rs.Close()
             Catch
+                reader.Close()
                 WriteErrorLog(Err.Description, "cmdImportDeletedFamilyGroupDetail_Click") : Me.Enabled = True : Exit Sub
             End Try
 
@@ -298,6 +307,7 @@ Partial Public Class Form1
             conn.Execute("Delete from DeletedBarCodes")
         Catch
             WriteErrorLog(Err.Description, "cmdImportDeletedBarCodes_Click")
+            CloseSQLConnection()
             UploadStarted = False : Me.Enabled = True : Exit Sub
         End Try
 

@@ -131,6 +131,7 @@ Module modIntegrator
             rs = FetchRs("Select * from " & TableName & " where " & ColName & "=" & IDVALUE)
             If rs.EOF Then
                 CheckId = False
+                rs.Close()
                 Exit Function
             End If
             rs.Close()
@@ -259,7 +260,7 @@ Module modIntegrator
             cmd = New SqlClient.SqlCommand(query, cn)
             ' The query must return XML, as with FOR XML. That output can hold several top-level
             ' elements, so they are wrapped in one Catalog root.
-            Dim rdr As XmlTextReader = cmd.ExecuteXmlReader()
+            Dim rdr As XmlReader = cmd.ExecuteXmlReader()
             rdr.MoveToContent()
             Dim sw As New StreamWriter(filename)
             sw.WriteLine("<?xml version='1.0'?>")
@@ -360,7 +361,7 @@ Module modIntegrator
         Try
             FetchRs_HO = New ADODB.Recordset
             Dim rs2 As New ADODB.Recordset
-            rs2.Open(str, conn, 1, 3)
+            rs2.Open(str, conn_HO, 1, 3)
             Return rs2
         Catch ee As Exception
             WriteErrorLog(Err.Description, "GetDetails")
@@ -399,14 +400,19 @@ Module modIntegrator
     End Function
     Public Function WriteErrorLog(ByVal ErrDescription As String, ByVal ErrorAt As String)
         Dim rs As New ADODB.Recordset
-        ' The "top 1" select is only there to open a cursor for AddNew on the log table.
-        rs = FetchRs("Select top 1 * from ErrorLogTable")
-        rs.AddNew()
-        rs.Fields("ErrorAt").Value = ErrorAt
-        rs.Fields("ErrorDescription").Value = ErrDescription
-        rs.Fields("ErrorDateTime").Value = Date.Now
-        rs.Update()
-        rs.Close()
+        Try
+            ' The "top 1" select is only there to open a cursor for AddNew on the log table. It is
+            ' opened here rather than through FetchRs, which logs its own failures through this
+            ' function; an entry that the log cannot take is dropped.
+            rs.Open("Select top 1 * from ErrorLogTable", conn, 1, 3)
+            rs.AddNew()
+            rs.Fields("ErrorAt").Value = ErrorAt
+            rs.Fields("ErrorDescription").Value = ErrDescription
+            rs.Fields("ErrorDateTime").Value = Date.Now
+            rs.Update()
+            rs.Close()
+        Catch ex As Exception
+        End Try
 
     End Function
     Public Sub CheckandAddDatabaseColumn(ByVal TableName As String, ByVal columnName As String, ByVal DataType As String)
@@ -524,7 +530,7 @@ Module modIntegrator
             For j = 0 To SpDataTable.Rows.Count - 1
                 For i = 0 To SpDataTable.Columns.Count - 1
                     If i = 0 Then
-                        rowstr = SpDataTable.Rows(j)(i)
+                        rowstr = SpDataTable.Rows(j)(i) & ""
                     Else
                         rowstr = rowstr & "," & SpDataTable.Rows(j)(i)
                     End If

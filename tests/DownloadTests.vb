@@ -54,10 +54,12 @@ Public Class DownloadTests
             f.HO("insert into Product_Categories_Level1 values (1, 'Shoes', 'd', 'X', @p0, 'X', @p1, 'N', 1, 'HO', 10)", T0, T0.AddHours(1))
             f.HO("insert into Product_Categories_Level1 values (2, 'Bags', null, 'X', null, 'X', @p0, 'N', 0, 'HO', 10)", T0.AddHours(2))
             f.HO("insert into Product_Categories_Level1 values (3, 'Stale', null, 'X', null, 'X', @p0, 'N', 1, 'HO', 10)", T0.AddHours(-1))
+            f.HO("insert into Product_Categories_Level1 values (4, 'Belts', null, 'X', null, 'X', @p0, 'N', 1, 'HO', 10)", T0)
             Fixture.Click(f.Form.CmdCategories)
             Check.Equal("Shoes|1|100", f.BranchRows("select Category_Name1, count(*), MaxDiscount from Product_Categories_Level1 where Category_Id1=1 group by Category_Name1, MaxDiscount"), "updated, not doubled")
             Check.Equal(False, f.BranchValue("select IsProduct from Product_Categories_Level1 where Category_Id1=2"), "new category")
             Check.Equal(0, f.BranchValue("select count(*) from Product_Categories_Level1 where Category_Id1=3"), "older row not fetched")
+            Check.Equal("Belts", f.BranchValue("select Category_Name1 from Product_Categories_Level1 where Category_Id1=4"), "row at the branch's newest time fetched")
             Check.Equal(1, f.Status("Categories"), "status")
             f.NoErrors()
         End Using
@@ -70,12 +72,14 @@ Public Class DownloadTests
                 f.Branch("insert into " & table & " (Category_Id2, Category_Name2, ModifiedDateTime) values (5, 'Old', @p0)", T0)
                 f.HO("insert into " & table & " values (5, 1, 'Boots', null, 'X', null, 'X', @p0, 'N', 'HO')", T0.AddHours(1))
                 f.HO("insert into " & table & " values (6, 1, 'Heels', null, 'X', @p0, 'X', @p0, 'N', 'HO')", T0.AddHours(2))
+                f.HO("insert into " & table & " values (7, 1, 'Clogs', null, 'X', @p0, 'X', @p0, 'N', 'HO')", T0)
             Next
             Fixture.Click(f.Form.cmdSubCategories)
             Fixture.Click(f.Form.cmdImportBrands)
             For Each table As String In New String() {"SubCategories", "Product_Categories_Level2"}
                 Check.Equal("Boots|1", f.BranchRows("select Category_Name2, count(*) from " & table & " where Category_Id2=5 group by Category_Name2"), table & " updated")
                 Check.Equal("Heels", f.BranchValue("select Category_Name2 from " & table & " where Category_Id2=6"), table & " added")
+                Check.Equal("Clogs", f.BranchValue("select Category_Name2 from " & table & " where Category_Id2=7"), table & " at the branch's newest time")
             Next
             Check.Equal(1, f.Status("Sub Categories"), "sub category status")
             Check.Equal(1, f.Status("Brands"), "brand status")
@@ -93,11 +97,12 @@ Public Class DownloadTests
             f.Branch("insert into Sizes_Dtl values (90, 9, 'Gone', 'B01')")
             f.HO("insert into Products_Colors_List values (1, 'Red', 'X', @p0, @p0, 'HO')", T0.AddHours(1))
             f.HO("insert into Products_Colors_List values (2, 'Blue', 'X', @p0, @p0, 'HO')", T0.AddHours(1))
+            f.HO("insert into Products_Colors_List values (3, 'Green', 'X', @p0, @p0, 'HO')", T0)
             f.HO("insert into Sizes_Master values (1, 'Shoe UK', 'X', @p0, @p0, 'HO')", T0.AddHours(1))
             f.HO("insert into Sizes_Dtl values (10, 1, '6', 'HO')")
             f.HO("insert into Sizes_Dtl values (11, 1, '7', 'HO')")
             Fixture.Click(f.Form.CMDSIZES)
-            Check.Equal("Blue;Red", f.BranchRows("select ColorName from Products_Colors_List order by ColorName"), "colours")
+            Check.Equal("Blue;Green;Red", f.BranchRows("select ColorName from Products_Colors_List order by ColorName"), "colours")
             Check.Equal("Shoe UK", f.BranchRows("select SizeName from Sizes_Master"), "sizes")
             Check.Equal("6;7", f.BranchRows("select SizeDtlName from Sizes_Dtl order by SizeDtlId"), "size lines")
             Check.Equal(1, f.Status("Colors"), "colour status")
@@ -117,21 +122,24 @@ Public Class DownloadTests
             f.Branch("insert into Product_Master (Central_Product_Code, Product_Name, MainProductCode, ModifiedDateTime) values ('P2', 'Old', 'P2', @p0)", T0)
             AddProduct(f, "P1", T0.AddHours(1), New Byte() {1, 2, 3, 250})
             AddProduct(f, "P2", T0.AddHours(2), Nothing, "O'Brien boot")
+            AddProduct(f, "P3", T0.AddMinutes(30))
+            f.HO("update Product_Master set MainProductCode=null where Central_Product_Code='P3'")
             Fixture.Click(f.Form.cmdImportProducts)
             Check.Equal("Boot|99999|0", f.BranchRows("select Product_Name, Category_ID2, Weight from Product_Master where Central_Product_Code='P1'"), "new product")
             Check.Equal("01-02-03-FA", BitConverter.ToString(CType(f.BranchValue("select Prod_Image from Product_Master where Central_Product_Code='P1'"), Byte())), "image copied")
+            Check.Equal("Boot", f.BranchValue("select Product_Name from Product_Master where Central_Product_Code='P3'"), "product without main code")
             Check.Equal("O'Brien boot|1", f.BranchRows("select Product_Name, count(*) from Product_Master where Central_Product_Code='P2' group by Product_Name"), "updated product")
             Check.Equal(1, f.Status("Products Master"), "status")
             f.NoErrors()
         End Using
     End Sub
 
-    ''' <summary>More than 500 changed products come in pages of 500 until all are in.</summary>
+    ''' <summary>More than 500 changed products come in pages of 500 until all are in, also when more than 500 share one time.</summary>
     Public Sub TestImportProductsInPagesOf500()
         Using f As New Fixture
             f.Load()
             For i As Integer = 1 To 502
-                AddProduct(f, "Q" & i, T0.AddSeconds(i))
+                AddProduct(f, "Q" & i, If(i < 502, T0, T0.AddHours(1)))
             Next
             Fixture.Click(f.Form.cmdImportProducts)
             Check.Equal(502, f.BranchValue("select count(*) from Product_Master"), "all products")
@@ -180,7 +188,9 @@ Public Class DownloadTests
         Using f As New Fixture
             f.Load()
             AddBarcodes(f)
+            f.HO("insert into Product_Supplier_BarCodes values (3, 'P1', '5000003', 'N', 'X', @p0, 'X', @p0, 'HO', 'S1', 'Supplier one', 12, 22, 1, 1, 'p4', 'Y', '3 days', 20)", T0)
             Fixture.Click(f.Form.cmdImportBarcodes_suppliers)
+            Check.Equal("5000003", f.BranchValue("select Supplier_Product_Code from Product_Supplier_BarCodes where Product_Supplier_Id=3"), "barcode at the branch's newest time")
             Check.Equal("5000001|S1|1", f.BranchRows("select Supplier_Product_Code, Supplier_Code, Unit_Of_Sale_Equivalent from Product_Supplier_BarCodes where Product_Supplier_Id=1"), "barcode with supplier, no equivalent made 1")
             Check.Equal("5000002|11", f.BranchRows("select Supplier_Product_Code, Purchase_Price from Product_Supplier_BarCodes where Product_Supplier_Id=2"), "updated barcode")
             Check.Equal(1, f.Status("Products_Supplier_Barcodes"), "status")
@@ -194,9 +204,11 @@ Public Class DownloadTests
             f.Branch("insert into Supplier_Details (Supplier_Code, Supplier_Name, ModifiedDateTime) values ('S2', 'Old', @p0)", T0)
             f.HO("insert into Supplier_Details (Supplier_Code, Supplier_Name, Town, CreditLimit, ModifiedDateTime, Is_Deleted) values ('S1', 'Acme', 'Leeds', 500, @p0, 'N')", T0.AddHours(1))
             f.HO("insert into Supplier_Details (Supplier_Code, Supplier_Name, ModifiedDateTime, Is_Deleted) values ('S2', 'Bolt & Co', @p0, 'N')", T0.AddHours(2))
+            f.HO("insert into Supplier_Details (Supplier_Code, Supplier_Name, ModifiedDateTime, Is_Deleted) values ('S3', 'Cole', @p0, 'N')", T0)
             Fixture.Click(f.Form.cmdImportSuppliers)
             Check.Equal("Acme|Leeds|500|B01", f.BranchRows("select Supplier_Name, Town, CreditLimit, Br_Code from Supplier_Details where Supplier_Code='S1'"), "new supplier")
             Check.Equal("Bolt & Co|1", f.BranchRows("select Supplier_Name, count(*) from Supplier_Details where Supplier_Code='S2' group by Supplier_Name"), "updated supplier")
+            Check.Equal("Cole", f.BranchValue("select Supplier_Name from Supplier_Details where Supplier_Code='S3'"), "supplier at the branch's newest time")
             Check.Equal(1, f.Status("Suppliers"), "status")
             f.NoErrors()
         End Using
@@ -218,6 +230,8 @@ Public Class DownloadTests
             Check.Equal(0, f.BranchValue("select count(*) from Promotions_Detail"), "withdrawn promotion's lines")
             Check.Equal(0, f.BranchValue("select count(*) from DeletedTableIDS"), "ID list cleared")
             Check.Equal(1, f.Status("Promotions Master"), "status")
+            Fixture.Click(f.Form.cmdPromotionsMaster)
+            Check.Equal("Spring;Summer", f.BranchRows("select Promotion_Name from Promotions_Master order by Promotion_Id"), "kept when no ID list came")
             f.NoErrors()
         End Using
     End Sub
@@ -234,6 +248,8 @@ Public Class DownloadTests
             Fixture.Click(f.Form.cmdPromtionsDetails)
             Check.Equal("11|2;12|0", f.BranchRows("select Promotion_DetailID, Buying_Qty from Promotions_Detail order by Promotion_DetailID"), "promotion lines")
             Check.Equal(1, f.Status("Promotions Detail"), "status")
+            Fixture.Click(f.Form.cmdPromtionsDetails)
+            Check.Equal(2, f.BranchValue("select count(*) from Promotions_Detail"), "kept when no ID list came")
             f.NoErrors()
         End Using
     End Sub
@@ -258,11 +274,12 @@ Public Class DownloadTests
             f.HO("insert into ProductMovement_Dtl (ProductMovementCode, FromLocation, ToLocation, CentralProductCode, MovedDateTime, Quantity, Br_Code, ExternalBranch, CostPrice, Transferred) values (7, 'WH', 'B01', 'P1', @p0, 4, 'B02', 1, 40, 0)", T0)
             f.HO("insert into ProductMovement_Dtl (ProductMovementCode, FromLocation, ToLocation, CentralProductCode, MovedDateTime, Quantity, Br_Code, ExternalBranch, CostPrice, Transferred) values (7, 'WH', 'B01', 'P2', @p0, 2, 'B02', 1, 10, null)", T0)
             f.HO("insert into ProductMovement_Dtl (ProductMovementCode, FromLocation, ToLocation, CentralProductCode, MovedDateTime, Quantity, Br_Code, ExternalBranch, CostPrice, Transferred) values (8, 'WH', 'B03', 'P1', @p0, 9, 'B02', 1, 90, 0)", T0)
+            f.HO("insert into ProductMovement_Dtl (ProductMovementCode, FromLocation, ToLocation, CentralProductCode, MovedDateTime, Quantity, Br_Code, ExternalBranch, CostPrice, Transferred) values (9, 'WH', 'B01', 'P3', @p0, 1, 'B02', 1, 15, 0)", T0)
             Fixture.Click(f.Form.cmdImportStockTransfer)
-            Check.Equal("Confirmed|50|7|B01", f.BranchRows("select StockInStatus, StockIn_TotalValue, BranchMovementCode, Br_Code from StockIn_Master"), "stock in")
-            Check.Equal(2, f.BranchValue("select count(*) from StockIn_Dtl"), "stock in lines")
-            Check.Equal("P1|4;P2|2", f.BranchRows("select CentralProductCode, Quantity from Stock_Transactions where DestinationLocation='SF' order by CentralProductCode"), "stock booked")
-            Check.Equal("True;True;False", f.HORows("select Transferred from ProductMovement_Dtl order by ProductMovementDetailID"), "head office rows flagged")
+            Check.Equal("Confirmed|50|7|B01;Confirmed|15|9|B01", f.BranchRows("select StockInStatus, StockIn_TotalValue, BranchMovementCode, Br_Code from StockIn_Master order by StockIn_MasterID"), "one stock in a movement")
+            Check.Equal(3, f.BranchValue("select count(*) from StockIn_Dtl"), "stock in lines")
+            Check.Equal("P1|4;P2|2;P3|1", f.BranchRows("select CentralProductCode, Quantity from Stock_Transactions where DestinationLocation='SF' order by CentralProductCode"), "stock booked")
+            Check.Equal("True;True;False;True", f.HORows("select Transferred from ProductMovement_Dtl order by ProductMovementDetailID"), "head office rows flagged")
             Check.Equal(1, f.Status("Stock In"), "status")
             f.NoErrors()
         End Using
@@ -304,10 +321,11 @@ Public Class DownloadTests
             f.HO("insert into TextproGRN (ObsatiaOrderRef, ProductCode, quantityDespatched, Complete, DownloadDateTime, Transferred) values ('B01/100', 'P1', 3, 'N', @p0, 0)", T0)
             f.HO("insert into TextproGRN (ObsatiaOrderRef, ProductCode, quantityDespatched, Complete, DownloadDateTime) values ('B01/100', 'P1', 2, 'Y', @p0)", T0.AddHours(1))
             f.HO("insert into TextproGRN (ObsatiaOrderRef, ProductCode, quantityDespatched, Complete, DownloadDateTime, Transferred) values ('B02/7', 'P1', 9, 'Y', @p0, 0)", T0)
+            f.HO("insert into TextproGRN (ObsatiaOrderRef, ProductCode, quantityDespatched, Complete, DownloadDateTime, Transferred) values ('7', 'P1', 8, 'Y', @p0, 0)", T0)
             Fixture.Click(f.Form.cmdImportGRNS)
             Check.Equal("3;2", f.BranchRows("select quantityDespatched from TextproGRN order by DownloadDateTime"), "this branch's GRNs")
             Check.Equal(5, f.BranchValue("select QTY_RECEIVED from Purchase_Order_Details"), "received quantity")
-            Check.Equal("True;True;False", f.HORows("select isNull(Transferred,0) from TextproGRN order by GRNRef"), "head office rows flagged")
+            Check.Equal("True;True;False;False", f.HORows("select isNull(Transferred,0) from TextproGRN order by GRNRef"), "head office rows flagged")
             f.NoErrors()
         End Using
     End Sub
@@ -319,14 +337,17 @@ Public Class DownloadTests
             f.Branch("insert into ProductPacksLinking values (2, 'P1', 1, 1, 1, 'OLD', 'X', @p0, 'X', @p0, 'N')", T0)
             f.HO("insert into ProductDefinitionsList values (1, 'Pile', 'X', @p0, 'X', @p1, 'N')", T0, T0.AddHours(1))
             f.HO("insert into ProductDefinitionsList values (2, 'Width', 'X', @p0, 'X', @p1, 'N')", T0, T0.AddHours(2))
+            f.HO("insert into ProductDefinitionsList values (3, 'Colour', 'X', @p0, 'X', @p0, 'N')", T0)
             f.HO("insert into ProductAtrributesLinking values (1, 1, 'Deep', 'P1', 'X', @p0, 'X', @p0, 'N')", T0)
             f.HO("insert into ProductPacksLinking values (1, 'P1', 1, 10, 2.5, '990001', 'X', @p0, 'X', @p1, 'N')", T0, T0.AddHours(1))
             f.HO("insert into ProductPacksLinking values (2, 'P1', 2, 20, 5, '990002', 'X', @p0, 'X', @p1, 'N')", T0, T0.AddHours(1))
+            f.HO("insert into ProductPacksLinking values (3, 'P1', 3, 30, 7.5, '990003', 'X', @p0, 'X', @p0, 'N')", T0)
             Fixture.Click(f.Form.cmdImportProductAttributes)
             Fixture.Click(f.Form.cmdImportProductPacksInfo)
-            Check.Equal("Pile;Width", f.BranchRows("select ProductDefinition from ProductDefinitionsList order by ProductDefinitionID"), "definitions")
+            Check.Equal("Pile;Width;Colour", f.BranchRows("select ProductDefinition from ProductDefinitionsList order by ProductDefinitionID"), "definitions")
             Check.Equal("Deep", f.BranchValue("select AttributeDesc from ProductAtrributesLinking"), "attribute")
-            Check.Equal("990001|2.5;990002|5", f.BranchRows("select PackBarcode, PackSize from ProductPacksLinking order by ProductPackID"), "packs")
+            Check.Equal("990001|2.5;990002|5;990003|7.5", f.BranchRows("select PackBarcode, PackSize from ProductPacksLinking order by ProductPackID"), "packs")
+            Check.Equal(1, f.Status("ProductDefinitionsList"), "definition status")
             Check.Equal(1, f.Status("ProductAtrributesLinking"), "attribute status")
             Check.Equal(1, f.Status("ProductPacksLinking"), "pack status")
             f.NoErrors()

@@ -27,6 +27,21 @@ Public Class StartTests
         End Using
     End Sub
 
+    ''' <summary>With the database out of reach, opening the links gives up instead of looping between a query and the error log.</summary>
+    Public Sub TestUnreachableDatabaseDoesNotLoop()
+        Using f As New Fixture
+            Dim server As String = ServerName
+            ServerName = "127.0.0.1,1"
+            Try
+                OpenConnection()
+                Check.Equal(0, conn.State, "branch link closed")
+            Finally
+                ServerName = server
+                OpenConnection()
+            End Try
+        End Using
+    End Sub
+
     Public Sub TestShowButtonsLeavesOnlySyncNowAndLabels()
         Using f As New Fixture
             f.Branch("insert into efp (ShowButtons) values (1)")

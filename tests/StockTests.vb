@@ -41,6 +41,11 @@ Public Class StockTests
             Check.Equal("S3|PA|4;S3|PB|9", f.BranchRows("select Br_Code, CentralProductCode, BranchStock from BranchStocks where Br_Code='S3' order by CentralProductCode"), "other branch's stock")
             Check.Equal(1, f.Status("Branch Stock"), "status")
             f.NoErrors()
+            Dim url As String = FTP
+            FTP = "http://127.0.0.1:1/StockService.asmx"
+            Fixture.Click(f.Form.cmdImportBranchStocks_WS)
+            FTP = url
+            Check.Equal(1, f.BranchValue("select count(*) from BranchUploadStatus where TableName='Branch Stock' and Status=0"), "a run without the service is not marked done")
         End Using
     End Sub
 

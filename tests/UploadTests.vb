@@ -46,7 +46,7 @@ Public Class UploadTests
             Fixture.Click(f.Form.cmdExportSalesDetails)
             Check.Equal("1|P1|50|B01|0001;2|P2|5|B01|0001", f.HORows("select Sales_Order_DtlId, CentralProductCode, TotalLinePrice, Br_Code, EmployeeLinkedToSales from Sales_dtl order by Sales_Order_DtlId"), "lines at head office")
             Check.Equal(2, f.BranchValue("select count(*) from Sales_dtl where Transferred=1"), "flagged")
-            Check.Equal(1, f.Status("Sales_Mst"), "status")
+            Check.Equal(1, f.Status("Sales_dtl"), "status")
             f.NoErrors()
         End Using
     End Sub
@@ -64,6 +64,7 @@ Public Class UploadTests
             Check.Equal("1|P1|0;2|P2|2", f.HORows("select Refund_DtlID, RefundProductCode, CostPrice from Refund_Detail order by Refund_DtlID"), "refund lines")
             Check.Equal("2|2", f.BranchRows("select (select count(*) from Refund_Mst where Transferred=1), (select count(*) from Refund_Detail where Transferred=1)"), "flagged")
             Check.Equal(1, f.Status("Refund_Mst"), "status")
+            Check.Equal(1, f.Status("Refund_Detail"), "detail status")
             f.NoErrors()
         End Using
     End Sub
@@ -111,6 +112,7 @@ Public Class UploadTests
             Check.Equal("5|B01", f.HORows("select ProductMovementCode, Br_Code from ProductMovement_Mst"), "movement header")
             Check.Equal("P1|B02|False;P2|B02|False", f.HORows("select CentralProductCode, ToLocation, Transferred from ProductMovement_Dtl order by CentralProductCode"), "movement lines")
             Check.Equal("True;True;False", f.BranchRows("select Transferred from ProductMovement_Dtl order by ProductMovementDetailID"), "external lines flagged")
+            Check.Equal(1, f.Status("Stock Transfer"), "status")
             Fixture.Click(f.Form.cmdExportStockTransfer)
             Check.Equal(2, f.HOValue("select count(*) from ProductMovement_Dtl"), "not sent twice")
             f.NoErrors()
@@ -147,6 +149,9 @@ Public Class UploadTests
             Check.Equal(True, f.HOValue("select ServiceLocation from Branch_Stock_Transactions where TransactionID=3"), "flags kept")
             Check.Equal(1, f.Status("Stock History"), "status")
             f.NoErrors()
+            f.Branch("insert into Stock_Transactions (CentralProductCode, TransactionType, Quantity) values ('P1', 'Sale', 1)")
+            Fixture.Click(f.Form.Button1)
+            Check.Equal(1, f.BranchValue("select count(*) from BranchUploadStatus where TableName='Stock History' and Status=0"), "a failed run is not marked done")
         End Using
     End Sub
 
@@ -171,11 +176,12 @@ Public Class UploadTests
             f.Load()
             f.HO("insert into Supplier_Details (Supplier_Code, Supplier_Name) values ('S1', 'Acme')")
             f.Branch("insert into Purchase_Orders (PUR_ORDER_CODE, ORDER_DATE, SUPPLIER_CODE, IS_DELETED, STATUS, BRANCHCODE, MODIFIEDDATETIME, ExchangeRate, BranchPurchase_FromHO, TotalInc_VAT, Br_Code) values ('B01/1', @p0, 'S1', 'N', 'Open', 'B01', @p0, 1, 1, 120, 'B01')", T0)
+            f.Branch("update Purchase_Orders set NOTES='Ann''s order'")
             f.Branch("insert into Purchase_Orders (PUR_ORDER_CODE, ORDER_DATE, SUPPLIER_CODE, MODIFIEDDATETIME, Br_Code) values ('B01/2', @p0, 'NOPE', @p0, 'B01')", T0)
             f.Branch("insert into Purchase_Order_Details (PUR_ORDER_CODE, CentralProductCode, COST_PER_UOP, QTY_IN_UOP, TOTAL_COST, ModifiedDate) values ('B01/1', 'P1', 10, 12, 120, @p0)", T0)
             f.Branch("insert into Purchase_Order_Details (PUR_ORDER_CODE, CentralProductCode, COST_PER_UOP, QTY_IN_UOP, TOTAL_COST, ModifiedDate) values ('B01/2', 'P2', 1, 1, 1, @p0)", T0)
             Fixture.Click(f.Form.cmdExportPOS)
-            Check.Equal("B01/1|S1|120|True|B01", f.HORows("select PUR_ORDER_CODE, SUPPLIER_CODE, TotalInc_VAT, BranchPurchase_FromHO, Br_Code from Purchase_Orders"), "accepted order")
+            Check.Equal("B01/1|S1|120|True|B01|Ann's order", f.HORows("select PUR_ORDER_CODE, SUPPLIER_CODE, TotalInc_VAT, BranchPurchase_FromHO, Br_Code, NOTES from Purchase_Orders"), "accepted order")
             Check.Equal("B01/1|P1|12", f.HORows("select PUR_ORDER_CODE, CentralProductCode, QTY_IN_UOP from Purchase_Order_Details"), "accepted line")
             Check.Equal("B01/1|True;B01/2|", f.BranchRows("select PUR_ORDER_CODE, Transferred from Purchase_Orders order by PUR_ORDER_CODE"), "orders flagged")
             Check.Equal("B01/1|True;B01/2|", f.BranchRows("select PUR_ORDER_CODE, Transferred from Purchase_Order_Details order by PUR_ORDER_CODE"), "lines flagged")
