@@ -4,7 +4,7 @@ Imports ADODB
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
+#Region "Export Payments, End Of Day, Stock Valuation and Reorder"
 
 
     Private Sub cmdExportPaymentDetails_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExportPaymentDetails.Click

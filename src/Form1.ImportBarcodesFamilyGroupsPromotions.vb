@@ -126,7 +126,6 @@ Partial Public Class Form1
             Dim nLen As Integer
             'Get the length of the attributes
             nLen = xmlR.AttributeCount
-            '#2457
             Try
                 rsTemp = FetchRs("Select FamilyGroupID,FamilyGroupName,Description, CreatedDateTime,ModifiedDateTime from Product_FamilyGroup_Master  where FamilyGroupID=" & NumericAttribute(xmlR.GetAttribute(0)))
 
@@ -229,7 +228,6 @@ Partial Public Class Form1
             Dim nLen As Integer
             'Get the length of the attributes
             nLen = xmlR.AttributeCount
-            '#2457
             Try
 
                 rsTemp = FetchRs("Select FamilyGroup_DetailId,FamilyGroup_MasterID,CentralProductCode,CreatedDateTime,ModifiedDateTime from Product_FamilyGroup_Detail where FamilyGroup_DetailId=" & NumericAttribute(xmlR.GetAttribute(0)))

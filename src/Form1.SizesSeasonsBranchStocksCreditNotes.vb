@@ -2,7 +2,6 @@ Imports System
 Imports ADODB
 Imports System.Data
 Imports System.Data.SqlClient
-Imports SCANAPI
 Imports System.Drawing.Printing
 Imports System.Threading
 Partial Public Class Form1

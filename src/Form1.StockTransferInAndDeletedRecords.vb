@@ -14,12 +14,7 @@ Partial Public Class Form1
 
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-
-#End Region
-
-#Region "Stock Transfer  - Upload Completed version "
+#Region "Stock Transfer"
 
     Private Sub cmdImportStockTransfer_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdImportStockTransfer.Click
 

@@ -1,10 +1,6 @@
 Imports System.Data.SqlClient
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
-#Region " Windows Form Designer generated code "
-
-#End Region
-
     ''' <summary>
     ''' Hides the window before the tray icon appears. The icon file is loaded from the startup
     ''' folder on every call, so a missing file throws here.
