@@ -152,7 +152,7 @@ Partial Public Class Form1
         Call Tray()
 
         OpenConnection()
-        GetrBranchCode()
+        GetBranchCode()
         UpdateDefaultValues()
         CheckandAddDatabaseColumn("User_ClockIn_ClockOut", "Transferred", "bit")
         CheckandAddDatabaseColumn("Branch_Information", "PLUType", "varchar(20)")

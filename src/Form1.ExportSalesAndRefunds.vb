@@ -22,7 +22,7 @@ Partial Public Class Form1
         Dim UploadTime As Long
         ' This ID is captured before any row is sent, and the status update at the end marks this
         ' ID rather than one read after the upload.
-        Dim LastIDUploaded As Decimal = GetMaxID_Upload("Sales_Mst")
+        Dim UploadID As Decimal = GetMaxID_Upload("Sales_Mst")
 
         ' The isNull wrappers turn missing optional values into '' or 0, so the concatenated
         ' procedure call gets a literal instead of an empty gap. Text values go in single quotes
@@ -53,7 +53,7 @@ Partial Public Class Form1
             Me.Enabled = True
             Exit Sub
         End Try
-        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & LastIDUploaded)
+        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & UploadID)
         Call CloseSQLConnection()
         Me.Enabled = True
     End Sub
@@ -67,7 +67,7 @@ Partial Public Class Form1
         Me.Enabled = False
         Dim StartTime As Date = Now
         Dim UploadTime As Long
-        Dim LastIDUploaded As Decimal = GetMaxID_Upload("Sales_dtl")
+        Dim UploadID As Decimal = GetMaxID_Upload("Sales_dtl")
 
         Dim qry As String = "Select Sales_Order_DtlId,Sales_OrderID,CentralProductCode,isNull(SupplierCode,'')  as SupplierCode,ProductDescription,Qty,isNull(DiscountType,'') as DiscountType,isNull(DiscountValue,0) as DiscountValue,isNull(ReasonForDiscount,'') as ReasonForDiscount,isNull(PromotionalDiscountType,'') as PromotionalDiscountType,isNull(PromotionalDiscountValue,0) as PromotionalDiscountValue,VatAmt,UnitOfSale,UnitPrice,TotalLinePrice,VatPercentage,CostPrice,isNull(OverallDiscPercentage,0) as OverallDiscPercentage,'0001' as EmployeeLinkedToSales,'" & FixQuotes(gBranchCode) & "' as Br_Code " & _
                                 " from Sales_dtl where (Transferred is null or Transferred=0) "
@@ -90,7 +90,7 @@ Partial Public Class Form1
             Exit Sub
         End Try
         Call CloseSQLConnection()
-        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & LastIDUploaded)
+        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & UploadID)
         Me.Enabled = True
     End Sub
 
@@ -103,7 +103,7 @@ Partial Public Class Form1
         Me.Enabled = False
         Dim StartTime As Date = Now
         Dim UploadTime As Long
-        Dim LastIDUploaded As Decimal = GetMaxID_Upload("Refund_Mst")
+        Dim UploadID As Decimal = GetMaxID_Upload("Refund_Mst")
 
         'Export Refund
         Dim qry As String = "Select RefundID,isNull(Sales_OrderID,0) as Sales_OrderID,RefundDateTime,'0001'  as RefundedBy,RefundTill,RefundAmount,RefundPaidAmt ,Change,isNull(CustomerID,'') as CustomerID,isNull(RefundVat,0) as RefundVat,RefundPercentage,'" & FixQuotes(gBranchCode) & "' as Br_Code,RefundActuallyPaidExcludingCredit " & _
@@ -123,7 +123,7 @@ Partial Public Class Form1
             Me.Enabled = True
             Exit Sub
         End Try
-        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & LastIDUploaded)
+        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & UploadID)
         Call CloseSQLConnection()
         Me.Enabled = True
     End Sub
@@ -137,7 +137,7 @@ Partial Public Class Form1
         Me.Enabled = False
         Dim StartTime As Date = Now
         Dim UploadTime As Long
-        Dim LastIDUploaded As Decimal = GetMaxID_Upload("Refund_Detail")
+        Dim UploadID As Decimal = GetMaxID_Upload("Refund_Detail")
 
         'Export Refund Detail
         Dim qry As String = "Select Refund_DtlID,Refund_MstId,RefundQty,RefundUnitPrice,RefundProductCode,isNull(RefundSupplierCode,'') as RefundSupplierCode,RefundProductDescription,RefundLinePrice,RefundLineVat,RefundUnit,Refund_VatPercentage,'" & FixQuotes(gBranchCode) & "' as Br_Code,isNull(CostPrice,0) as CostPrice from Refund_Detail where (Transferred is Null or Transferred=0)"
@@ -157,7 +157,7 @@ Partial Public Class Form1
             Exit Sub
         End Try
         Call CloseSQLConnection()
-        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & LastIDUploaded)
+        conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & UploadID)
         Me.Enabled = True
     End Sub
 

@@ -110,7 +110,7 @@ Partial Public Class Form1
         With modIntegrator.conn
 
             Dim NewID As Decimal
-            Dim WarehouseCode As String
+            Dim ProductCode As String
             Dim strCmd As String
             NewID = modIntegrator.GetMaxID_Upload("Products_Qty_PriceList")
             Try
@@ -127,30 +127,30 @@ Partial Public Class Form1
                 End If
                 rsMaxDate.Close()
 
-                Dim dtProductMaster As DataTable
+                Dim dtPrices As DataTable
                 strsql = "Select Product_Qty_Id,CentralProductCode,Number_Of_Items,isNull(Price,0) as Price,isnull(Is_Deleted,'N') AS Is_Deleted,isnull(WarehousePrice,0) as WarehousePrice," & _
                          "isnull(MailOrderPrice,0) as MailOrderPrice,isnull(WebPrice,0) as WebPrice,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,  ModifiedDateTime,Stock_Max_Level,ReOrder_Level from" & _
                          " Product_Qty_PriceList_Branch where CentralProductCode<>'' and Br_Code='" & modIntegrator.gBranchCode & "' and " & _
                          "ModifiedDateTime>='" & modIntegrator.FormatDateAlongTime(FromDate) & "' and CentralProductCode in (Select Distinct Central_Product_Code from Product_Master)  order by ModifiedDateTime "
 
-                dtProductMaster = modIntegrator.Loaddatatable(strsql, GHO_Sqlstring)
-                For i As Integer = 0 To dtProductMaster.Rows.Count - 1
-                    WarehouseCode = dtProductMaster.Rows(i)("CentralProductCode")
-                    strCmd = "Sp_Add_ModifyPrice_Stocks " & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("Product_Qty_Id")) & ",'" & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("CentralProductCode")) & "'," & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("Number_Of_Items")) & "," & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("Price")) & ",'0001','" & modIntegrator.FormatDateAlongTime(dtProductMaster.Rows(i)("CreatedDateTime")) & "','0001','" & modIntegrator.FormatDateAlongTime(dtProductMaster.Rows(i)("ModifiedDateTime")) & _
-                       "','" & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("Is_Deleted")) & "'," & dtProductMaster.Rows(i)("WarehousePrice") & "," & dtProductMaster.Rows(i)("MailOrderPrice") & "," & dtProductMaster.Rows(i)("WebPrice") & ",'" & modIntegrator.gBranchCode & "'," & modIntegrator.GetDecimalValue(dtProductMaster.Rows(i)("Stock_Max_Level")) & "," & modIntegrator.GetDecimalValue(dtProductMaster.Rows(i)("ReOrder_Level"))
-                    modIntegrator.ExcuteQry_SqlConn_Scalar("Sp_Add_ModifyPrice_Stocks " & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("Product_Qty_Id")) & ",'" & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("CentralProductCode")) & "'," & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("Number_Of_Items")) & "," & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("Price")) & ",'0001','" & modIntegrator.FormatDateAlongTime(dtProductMaster.Rows(i)("CreatedDateTime")) & "','0001','" & modIntegrator.FormatDateAlongTime(dtProductMaster.Rows(i)("ModifiedDateTime")) & _
-                           "','" & modIntegrator.FixQuotes(dtProductMaster.Rows(i)("Is_Deleted")) & "'," & dtProductMaster.Rows(i)("WarehousePrice") & "," & dtProductMaster.Rows(i)("MailOrderPrice") & "," & dtProductMaster.Rows(i)("WebPrice") & ",'" & modIntegrator.gBranchCode & "'," & modIntegrator.GetDecimalValue(dtProductMaster.Rows(i)("Stock_Max_Level")) & "," & modIntegrator.GetDecimalValue(dtProductMaster.Rows(i)("ReOrder_Level")), sqlConn)
+                dtPrices = modIntegrator.Loaddatatable(strsql, GHO_Sqlstring)
+                For i As Integer = 0 To dtPrices.Rows.Count - 1
+                    ProductCode = dtPrices.Rows(i)("CentralProductCode")
+                    strCmd = "Sp_Add_ModifyPrice_Stocks " & modIntegrator.FixQuotes(dtPrices.Rows(i)("Product_Qty_Id")) & ",'" & modIntegrator.FixQuotes(dtPrices.Rows(i)("CentralProductCode")) & "'," & modIntegrator.FixQuotes(dtPrices.Rows(i)("Number_Of_Items")) & "," & modIntegrator.FixQuotes(dtPrices.Rows(i)("Price")) & ",'0001','" & modIntegrator.FormatDateAlongTime(dtPrices.Rows(i)("CreatedDateTime")) & "','0001','" & modIntegrator.FormatDateAlongTime(dtPrices.Rows(i)("ModifiedDateTime")) & _
+                       "','" & modIntegrator.FixQuotes(dtPrices.Rows(i)("Is_Deleted")) & "'," & dtPrices.Rows(i)("WarehousePrice") & "," & dtPrices.Rows(i)("MailOrderPrice") & "," & dtPrices.Rows(i)("WebPrice") & ",'" & modIntegrator.gBranchCode & "'," & modIntegrator.GetDecimalValue(dtPrices.Rows(i)("Stock_Max_Level")) & "," & modIntegrator.GetDecimalValue(dtPrices.Rows(i)("ReOrder_Level"))
+                    modIntegrator.ExcuteQry_SqlConn_Scalar("Sp_Add_ModifyPrice_Stocks " & modIntegrator.FixQuotes(dtPrices.Rows(i)("Product_Qty_Id")) & ",'" & modIntegrator.FixQuotes(dtPrices.Rows(i)("CentralProductCode")) & "'," & modIntegrator.FixQuotes(dtPrices.Rows(i)("Number_Of_Items")) & "," & modIntegrator.FixQuotes(dtPrices.Rows(i)("Price")) & ",'0001','" & modIntegrator.FormatDateAlongTime(dtPrices.Rows(i)("CreatedDateTime")) & "','0001','" & modIntegrator.FormatDateAlongTime(dtPrices.Rows(i)("ModifiedDateTime")) & _
+                           "','" & modIntegrator.FixQuotes(dtPrices.Rows(i)("Is_Deleted")) & "'," & dtPrices.Rows(i)("WarehousePrice") & "," & dtPrices.Rows(i)("MailOrderPrice") & "," & dtPrices.Rows(i)("WebPrice") & ",'" & modIntegrator.gBranchCode & "'," & modIntegrator.GetDecimalValue(dtPrices.Rows(i)("Stock_Max_Level")) & "," & modIntegrator.GetDecimalValue(dtPrices.Rows(i)("ReOrder_Level")), sqlConn)
                 Next
-                dtProductMaster.Dispose()
+                dtPrices.Dispose()
             Catch ex As Exception
-                If Err.Number = -2147217887 AndAlso LoadMissingProduct(WarehouseCode) Then
+                If Err.Number = -2147217887 AndAlso LoadMissingProduct(ProductCode) Then
                     ImportPricewithstock()
                     Exit Sub
                 End If
 
                 WriteErrorLog(strCmd, "prices")
 
-                WriteErrorLog(Err.Description & " At " & WarehouseCode, "ImportPricewithstock")
+                WriteErrorLog(Err.Description & " At " & ProductCode, "ImportPricewithstock")
                 UploadStarted = False
                 Me.Enabled = True
                 Exit Sub

@@ -120,12 +120,12 @@ Partial Public Class Form1
     End Sub
 
     Private Sub cmdImportotherbranchstocks_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdImportotherbranchstocks.Click
-        ImportBranchesStock_1()
+        ImportBranchesStock()
 
     End Sub
 
 
-    Private Sub ImportBranchesStock_1()
+    Private Sub ImportBranchesStock()
         Call OpenSQLConnection()
         Me.Enabled = False
         Dim ds As DataSet
@@ -169,28 +169,28 @@ Partial Public Class Form1
         Dim maxid As Decimal = GetMaxID_Upload("Credit Notes")
         Try
             Me.Enabled = False
-            Dim ds, MaxDatorsBR As Data.DataTable
+            Dim ds, MaxDateTable As Data.DataTable
             Dim ds1, Modified As Data.DataTable
             Dim BRs As Data.DataTable
             BRs = Loaddatatable("Select BranchCode from Branches_List", GBranch_Sqlstring)
             For i As Integer = 0 To BRs.Rows.Count - 1
-                MaxDatorsBR = Loaddatatable("Select isNull(max(modifiedDateTime),'01/01/1900') from CreditNote where Br_code='" & FixQuotes(BRs.Rows(i).Item("BranchCode")) & "'", GBranch_Sqlstring)
-                Modified = Loaddatatable("Select * from Creditnote where Br_code='" & FixQuotes(BRs.Rows(i).Item("BranchCode")) & "' and ModifiedDateTime>='" & FormatDateAlongTime(MaxDatorsBR.Rows(0).Item(0)) & "' order by ModifiedDateTime", GHO_Sqlstring)
+                MaxDateTable = Loaddatatable("Select isNull(max(modifiedDateTime),'01/01/1900') from CreditNote where Br_code='" & FixQuotes(BRs.Rows(i).Item("BranchCode")) & "'", GBranch_Sqlstring)
+                Modified = Loaddatatable("Select * from Creditnote where Br_code='" & FixQuotes(BRs.Rows(i).Item("BranchCode")) & "' and ModifiedDateTime>='" & FormatDateAlongTime(MaxDateTable.Rows(0).Item(0)) & "' order by ModifiedDateTime", GHO_Sqlstring)
                 For j As Integer = 0 To Modified.Rows.Count - 1
                     ExcuteQry_SqlConn_Scalar("InsertorUpdateCreditNote '" & FixQuotes(Modified.Rows(j).Item("CreditNoteID") & "") & "'," & GetDecimalValue(Modified.Rows(j).Item("CreditValue")) & ",'" & FormatDateAlongTime(Modified.Rows(j).Item("GeneratedDate")) & "'," & GetDecimalValue(Modified.Rows(j).Item("VoidValue")) & "," & IIf(Modified.Rows(j).Item("Picked") = False, 0, 1) & ",'" & FormatDateAlongTime(Modified.Rows(j).Item("CreatedDateTime")) & "','" & FormatDateAlongTime(Modified.Rows(j).Item("ModifiedDateTime")) & "'," & IIf(GetBitValue(Modified.Rows(j).Item("Transferred")) = False, 0, 1) & ",'" & FixQuotes(Modified.Rows(j).Item("Br_Code") & "") & "'," & GetDecimalValue(Modified.Rows(j).Item("OrderRef")) & ",'" & FixQuotes(Modified.Rows(j).Item("ReceivedBr_Code") & "") & "'", sqlConn)
                 Next
-                MaxDatorsBR.Dispose()
-                MaxDatorsBR = Nothing
+                MaxDateTable.Dispose()
+                MaxDateTable = Nothing
             Next
             BRs.Dispose()
             BRs = Nothing
-            MaxDatorsBR = Loaddatatable("Select isNull(max(modifiedDateTime),'01/01/1900') from CreditNote where Br_code='" & gBranchCode & "'", GHO_Sqlstring)
-            ds = Loaddatatable("Select * from Creditnote where Br_code='" & gBranchCode & "' and ModifiedDateTime>='" & FormatDateAlongTime(MaxDatorsBR.Rows(0).Item(0)) & "' order by ModifiedDateTime", GBranch_Sqlstring)
+            MaxDateTable = Loaddatatable("Select isNull(max(modifiedDateTime),'01/01/1900') from CreditNote where Br_code='" & gBranchCode & "'", GHO_Sqlstring)
+            ds = Loaddatatable("Select * from Creditnote where Br_code='" & gBranchCode & "' and ModifiedDateTime>='" & FormatDateAlongTime(MaxDateTable.Rows(0).Item(0)) & "' order by ModifiedDateTime", GBranch_Sqlstring)
             For j As Integer = 0 To ds.Rows.Count - 1
                 ExcuteQry_SqlConn_Scalar("InsertorUpdateCreditNote '" & FixQuotes(ds.Rows(j).Item("CreditNoteID") & "") & "'," & GetDecimalValue(ds.Rows(j).Item("CreditValue")) & ",'" & FormatDateAlongTime(ds.Rows(j).Item("GeneratedDate")) & "'," & GetDecimalValue(ds.Rows(j).Item("VoidValue")) & "," & IIf(ds.Rows(j).Item("Picked") = False, 0, 1) & ",'" & FormatDateAlongTime(ds.Rows(j).Item("CreatedDateTime")) & "','" & FormatDateAlongTime(ds.Rows(j).Item("ModifiedDateTime")) & "'," & IIf(GetBitValue(ds.Rows(j).Item("Transferred")) = False, 0, 1) & ",'" & FixQuotes(ds.Rows(j).Item("Br_Code") & "") & "'," & GetDecimalValue(ds.Rows(j).Item("OrderRef")) & ",'" & FixQuotes(ds.Rows(j).Item("ReceivedBr_Code") & "") & "'", sqlConn_HO)
             Next
             ds.Dispose()
-            MaxDatorsBR.Dispose()
+            MaxDateTable.Dispose()
             Me.Enabled = True
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdExportNImportCreditNotes_Click")

@@ -169,8 +169,8 @@ Partial Public Class Form1
                 conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & MaxID)
                 Me.Enabled = True : Exit Sub
             End If
-            Dim BranchDetailFile As String = Application.StartupPath & "\Upload\FamilyGroup_MASTERIDS.XML"
-            If System.IO.File.Exists(BranchDetailFile) = False Then
+            Dim xmlFile As String = Application.StartupPath & "\Upload\FamilyGroup_MASTERIDS.XML"
+            If System.IO.File.Exists(xmlFile) = False Then
                 conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & MaxID)
                 Me.Enabled = True : Exit Sub
             End If
@@ -233,8 +233,8 @@ Partial Public Class Form1
                 conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & MaxID)
                 Me.Enabled = True : Exit Sub
             End If
-            Dim BranchDetailFile As String = Application.StartupPath & "\Upload\FamilyGroup_DetailIDS.XML"
-            If System.IO.File.Exists(BranchDetailFile) = False Then
+            Dim xmlFile As String = Application.StartupPath & "\Upload\FamilyGroup_DetailIDS.XML"
+            If System.IO.File.Exists(xmlFile) = False Then
                 conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & MaxID)
 
                 Me.Enabled = True : Exit Sub

@@ -35,7 +35,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Wired to DoubleClick only. This reverses Tray.
     ''' </summary>
-    Sub NotifyIcon1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NotifyIcon1.DoubleClick
+    Sub NotifyIcon1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles NotifyIcon1.DoubleClick
         NotifyIcon1.Visible = False
         Me.Show()
         Me.WindowState = FormWindowState.Normal

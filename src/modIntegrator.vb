@@ -186,7 +186,7 @@ Module modIntegrator
             rs.Fields("ModifiedDateTime").Value = Date.Now
             rs.Fields("Is_Deleted").Value = "N"
             rs.Fields("IsProduct").Value = 1
-            ' gBranchCode is filled by GetrBranchCode, which must have run before this.
+            ' gBranchCode is filled by GetBranchCode, which must have run before this.
             rs.Fields("Br_Code").Value = gBranchCode
             rs.Fields("MaxDiscount").Value = 100
 
@@ -367,7 +367,7 @@ Module modIntegrator
             WriteErrorLog(Err.Description, "GetDetails")
         End Try
     End Function
-    Public Sub GetrBranchCode()
+    Public Sub GetBranchCode()
         Try
             Dim rs As New ADODB.Recordset
             rs = FetchRs("Select Br_Code from Branch_Information")
