@@ -12,8 +12,6 @@ Partial Public Class Form1
 
         Me.Enabled = False
 
-        Dim startDate As Date = Date.Now
-
         Dim UploadID As Decimal = GetMaxID_Upload("Payment_Details")
         Dim strSQL As String = "Select Payment_Id,isNull(Sales_OrderID,0) as Sales_OrderID,PaymentType,Payment_Amount,isnull(PaymentDetails,'') as PaymentDetails,Payment_Date,TillNo,'0001' as Payment_UserId,PaymentFor,isnull(Customer_PaymentId,'') as Customer_PaymentId,isNull(PettyCashID,0) as PettyCashID,ISnULL(RefundID,0) AS RefundID,isNull(Change,0) as Change,isNull(CustRefPaymentID,0) as CustRefPaymentID,isNull(ExchageType,'') as ExchageType,isNull(ExchangeRate,0) as ExchangeRate,isNull(TotalExchange_PaymentAmount,0) as TotalExchange_PaymentAmount,'" & gBranchCode & "' AS BR_CODE,isNull(Customer_AccNo,'') as Customer_AccNo from Payment_Details  where (Transferred is Null or Transferred=0)"
         Try
@@ -46,8 +44,6 @@ Partial Public Class Form1
         OpenSQLConnection()
         Me.Enabled = False
 
-        Dim startDate As Date = Date.Now
-
         Dim UploadID As Decimal = GetMaxID_Upload("End Of Day Balancing Master")
         Dim strSQL As String = "Select DailyBalancingId,TillNo,'0001' as OpeningBalanceVerifiedBy,DailyBalancingDateTime,'0001' as CreatedBy ,Variance,TotalAmount,isNull(Notes,'') as Notes,TotalSales,TotalRefund,TotalPettyCash,TotalCustomerPayments,OpeningBalance,BankedAmt,Cash,Card,Cheque,TotalCredit,TotalVoucher,TotalTransfer,'" & gBranchCode & "' AS BR_CODE,TotalCreditNote from EndDay_BalancingMst where (Transferred is Null or Transferred=0)"
         Try
@@ -76,8 +72,6 @@ Partial Public Class Form1
     Private Sub cmdExportEndOfDayDetail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExportEndOfDayDetail.Click
         OpenSQLConnection()
         Me.Enabled = False
-
-        Dim startDate As Date = Date.Now
 
         Dim UploadID As Decimal = GetMaxID_Upload("End Of Day Detail")
         Dim strSQL As String = "Select EndOfDay_DtlID,EndOfDay_MstID,DenominationValue,Quantity,DenominationText,'" & gBranchCode & "' AS BR_CODE from EndDay_Balancingdtl where (Transferred is Null or Transferred=0)"
@@ -210,7 +204,6 @@ Partial Public Class Form1
                 OpenConnection()
             End If
 
-            rsUpdate = New Recordset
             rsUpdate = FetchRs("Select LastLoadedTime from Branch_Information")
             If DateDiff(DateInterval.Hour, rsUpdate.Fields("LastLoadedTime").Value, Date.Now) >= Hour1 And UploadStarted = False Then
                 lblStatus.Visible = True

@@ -18,8 +18,6 @@ Partial Public Class Form1
         ' over the same unsent rows.
         Me.Enabled = False
 
-        Dim StartTime As Date = Now
-        Dim UploadTime As Long
         ' This ID is captured before any row is sent, and the status update at the end marks this
         ' ID rather than one read after the upload.
         Dim UploadID As Decimal = GetMaxID_Upload("Sales_Mst")
@@ -65,8 +63,6 @@ Partial Public Class Form1
     Private Sub cmdExportSalesDetails_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExportSalesDetails.Click
         Call OpenSQLConnection()
         Me.Enabled = False
-        Dim StartTime As Date = Now
-        Dim UploadTime As Long
         Dim UploadID As Decimal = GetMaxID_Upload("Sales_dtl")
 
         Dim qry As String = "Select Sales_Order_DtlId,Sales_OrderID,CentralProductCode,isNull(SupplierCode,'')  as SupplierCode,ProductDescription,Qty,isNull(DiscountType,'') as DiscountType,isNull(DiscountValue,0) as DiscountValue,isNull(ReasonForDiscount,'') as ReasonForDiscount,isNull(PromotionalDiscountType,'') as PromotionalDiscountType,isNull(PromotionalDiscountValue,0) as PromotionalDiscountValue,VatAmt,UnitOfSale,UnitPrice,TotalLinePrice,VatPercentage,CostPrice,isNull(OverallDiscPercentage,0) as OverallDiscPercentage,'0001' as EmployeeLinkedToSales,'" & FixQuotes(gBranchCode) & "' as Br_Code " & _
@@ -101,8 +97,6 @@ Partial Public Class Form1
     Private Sub cmdExportRefundMaster_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExportRefundMaster.Click
         Call OpenSQLConnection()
         Me.Enabled = False
-        Dim StartTime As Date = Now
-        Dim UploadTime As Long
         Dim UploadID As Decimal = GetMaxID_Upload("Refund_Mst")
 
         'Export Refund
@@ -135,8 +129,6 @@ Partial Public Class Form1
     Private Sub cmdExportRefundDetail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExportRefundDetail.Click
         Call OpenSQLConnection()
         Me.Enabled = False
-        Dim StartTime As Date = Now
-        Dim UploadTime As Long
         Dim UploadID As Decimal = GetMaxID_Upload("Refund_Detail")
 
         'Export Refund Detail

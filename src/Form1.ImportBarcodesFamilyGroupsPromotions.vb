@@ -13,8 +13,6 @@ Partial Public Class Form1
         Dim dtBarcodes As DataTable
         Dim drBarcodes As DataRow
         Dim rsTemp As New ADODB.Recordset
-        Dim rsInner As New ADODB.Recordset
-        Dim rsCount As New ADODB.Recordset
 
         Dim CentralCode As String
         Dim j As Integer
@@ -44,7 +42,7 @@ Partial Public Class Form1
                 drBarcodes = dtBarcodes.Rows(j)
                 CentralCode = drBarcodes.Item("CentralProductCode")
                 strBarcodes = "Sp_Add_ModifyBarcode " & drBarcodes.Item("Product_Supplier_Id") & ",'" & FixQuotes(drBarcodes.Item("CentralProductCode")) & "','" & FixQuotes(drBarcodes.Item("Supplier_Product_Code")) & "','" & FixQuotes(drBarcodes.Item("Is_Deleted")) & "','0001','" & FormatDateAlongTime(drBarcodes.Item("CreatedDateTime")) & "','0001','" & FormatDateAlongTime(drBarcodes.Item("ModifiedDateTime")) & "','" & gBranchCode & "'"
-                ExcuteQry_SqlConn_Scalar("Sp_Add_ModifyBarcode " & drBarcodes.Item("Product_Supplier_Id") & ",'" & FixQuotes(drBarcodes.Item("CentralProductCode")) & "','" & FixQuotes(drBarcodes.Item("Supplier_Product_Code")) & "','" & FixQuotes(drBarcodes.Item("Is_Deleted")) & "','0001','" & FormatDateAlongTime(drBarcodes.Item("CreatedDateTime")) & "','0001','" & FormatDateAlongTime(drBarcodes.Item("ModifiedDateTime")) & "','" & gBranchCode & "'", sqlConn)
+                ExcuteQry_SqlConn_Scalar(strBarcodes, sqlConn)
 
             Next
             dtBarcodes.Dispose()
@@ -116,7 +114,6 @@ Partial Public Class Form1
         'ignore started element
 
         xmlR.Read()
-        rsTemp = New ADODB.Recordset
         Do Until xmlR.EOF
             xmlR.Read()
             If xmlR.IsStartElement() = False Then
@@ -218,7 +215,6 @@ Partial Public Class Form1
         xmlR.Read()
         'ignore started element
         xmlR.Read()
-        rsTemp = New ADODB.Recordset
         Do Until xmlR.EOF
             xmlR.Read()
             If xmlR.IsStartElement() = False Then
@@ -297,7 +293,7 @@ Partial Public Class Form1
             SreaderMaster = GetValues_sql(strSQL, sqlConn_HO)
             Do While SreaderMaster.Read
                 strText = "AddPromotionHeader " & SreaderMaster("Promotion_Id") & ",'" & FixQuotes(SreaderMaster("Promotion_Name")) & "','" & FixQuotes(SreaderMaster("Description")) & "','" & FormatDateAlongTime(SreaderMaster("Promotion_From")) & "','" & FormatDateAlongTime(SreaderMaster("Promotion_To")) & "','" & FixQuotes(SreaderMaster("Type_Of_Promotion")) & "','0001','" & FormatDateAlongTime(SreaderMaster("CreatedDateTime")) & "','0001','" & FormatDateAlongTime(SreaderMaster("ModifiedDateTime")) & "','" & SreaderMaster("CreatedBranch") & "','" & SreaderMaster("ModifiedBranch") & "','" & SreaderMaster("ProductCode") & "'," & SreaderMaster("PromotionPrice")
-                ExcuteQry_SqlConn_Scalar("AddPromotionHeader " & SreaderMaster("Promotion_Id") & ",'" & FixQuotes(SreaderMaster("Promotion_Name")) & "','" & FixQuotes(SreaderMaster("Description")) & "','" & FormatDateAlongTime(SreaderMaster("Promotion_From")) & "','" & FormatDateAlongTime(SreaderMaster("Promotion_To")) & "','" & FixQuotes(SreaderMaster("Type_Of_Promotion")) & "','0001','" & FormatDateAlongTime(SreaderMaster("CreatedDateTime")) & "','0001','" & FormatDateAlongTime(SreaderMaster("ModifiedDateTime")) & "','" & SreaderMaster("CreatedBranch") & "','" & SreaderMaster("ModifiedBranch") & "','" & SreaderMaster("ProductCode") & "'," & SreaderMaster("PromotionPrice"), sqlConn)
+                ExcuteQry_SqlConn_Scalar(strText, sqlConn)
             Loop
             SreaderMaster.Close()
         Catch ex As Exception

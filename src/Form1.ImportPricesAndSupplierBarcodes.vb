@@ -14,7 +14,6 @@ Partial Public Class Form1
         Dim ProductCode, ErrStr As String
         Dim id As Decimal
         Dim dtTmp As DataTable
-        Dim dr As SqlDataReader
         Dim i As Integer
         Dim dtModifiedDt As Date
         OpenSQLConnection()
@@ -28,10 +27,7 @@ Partial Public Class Form1
         Try
 
 
-            Dim rs1, rs2, rsPrices As ADODB.Recordset
-            rs1 = New ADODB.Recordset
-            rs2 = New ADODB.Recordset
-            rsPrices = New ADODB.Recordset
+            Dim rs1 As ADODB.Recordset
 
             rs1 = FetchRs("Select isNull(max(ModifiedDateTime),'01/01/1900') as MaxTime from Product_Qty_PriceList")
             If rs1.EOF = False Then
@@ -51,8 +47,7 @@ Partial Public Class Form1
                 ProductCode = dtTmp.Rows(i)("CentralProductCode")
                 ErrStr = "Sp_Add_ModifyPrice " & FixQuotes(dtTmp.Rows(i)("Product_Qty_Id")) & ",'" & FixQuotes(dtTmp.Rows(i)("CentralProductCode")) & "'," & FixQuotes(dtTmp.Rows(i)("Number_Of_Items")) & _
                                 "," & FixQuotes(dtTmp.Rows(i)("Price")) & ",'0001','" & FormatDateAlongTime(dtTmp.Rows(i)("CreatedDateTime")) & "','0001','" & FormatDateAlongTime(dtTmp.Rows(i)("ModifiedDateTime")) & "','" & FixQuotes(dtTmp.Rows(i)("Is_Deleted")) & "'," & dtTmp.Rows(i)("WarehousePrice") & "," & dtTmp.Rows(i)("MailOrderPrice") & "," & dtTmp.Rows(i)("WebPrice") & ",'" & gBranchCode & "'"
-                ExcuteQry_SqlConn_Scalar("Sp_Add_ModifyPrice " & FixQuotes(dtTmp.Rows(i)("Product_Qty_Id")) & ",'" & FixQuotes(dtTmp.Rows(i)("CentralProductCode")) & "'," & FixQuotes(dtTmp.Rows(i)("Number_Of_Items")) & _
-                                "," & FixQuotes(dtTmp.Rows(i)("Price")) & ",'0001','" & FormatDateAlongTime(dtTmp.Rows(i)("CreatedDateTime")) & "','0001','" & FormatDateAlongTime(dtTmp.Rows(i)("ModifiedDateTime")) & "','" & FixQuotes(dtTmp.Rows(i)("Is_Deleted")) & "'," & dtTmp.Rows(i)("WarehousePrice") & "," & dtTmp.Rows(i)("MailOrderPrice") & "," & dtTmp.Rows(i)("WebPrice") & ",'" & gBranchCode & "'", sqlConn)
+                ExcuteQry_SqlConn_Scalar(ErrStr, sqlConn)
             Next
 
             Call dtTmp.Dispose()
@@ -84,7 +79,6 @@ Partial Public Class Form1
 
         Try
             Dim rs1, rsImage As ADODB.Recordset
-            rs1 = New ADODB.Recordset
             rsImage = New ADODB.Recordset
             Dim dr As SqlDataReader
 
@@ -125,11 +119,7 @@ Partial Public Class Form1
         id = GetMaxID_Upload("Products_Supplier_Barcodes")
 
         Dim rs1 As ADODB.Recordset
-        rs1 = New ADODB.Recordset
         Dim dtModifiedDt As Date
-        Dim rsBarcodes, rs2 As ADODB.Recordset
-        rsBarcodes = New ADODB.Recordset
-        rs2 = New ADODB.Recordset
 
         rs1 = FetchRs("Select isNull(max(ModifiedDateTime),'01/01/1900') as MaxTime from Product_Supplier_BarCodes")
         If rs1.EOF = False Then

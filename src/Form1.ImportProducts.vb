@@ -106,7 +106,6 @@ Partial Public Class Form1
 
         modIntegrator.conn.Execute("Update Product_Qty_PriceList set ModifiedDateTime='01/01/1900' where ModifiedDateTime is Null")
         Me.Enabled = False
-        Dim cn As SqlDataReader
         With modIntegrator.conn
 
             Dim NewID As Decimal
@@ -118,8 +117,6 @@ Partial Public Class Form1
                 Dim strsql As String
 
                 Dim rsMaxDate As New ADODB.Recordset
-                Dim rsUpdate As New ADODB.Recordset
-                Dim rsTemp As New ADODB.Recordset
 
                 rsMaxDate = modIntegrator.FetchRs("Select isNull(max(ModifiedDateTime),'01/01/1900') as MaxTime from Product_Qty_PriceList")
                 If Not rsMaxDate.EOF Then
@@ -138,8 +135,7 @@ Partial Public Class Form1
                     ProductCode = dtPrices.Rows(i)("CentralProductCode")
                     strCmd = "Sp_Add_ModifyPrice_Stocks " & modIntegrator.FixQuotes(dtPrices.Rows(i)("Product_Qty_Id")) & ",'" & modIntegrator.FixQuotes(dtPrices.Rows(i)("CentralProductCode")) & "'," & modIntegrator.FixQuotes(dtPrices.Rows(i)("Number_Of_Items")) & "," & modIntegrator.FixQuotes(dtPrices.Rows(i)("Price")) & ",'0001','" & modIntegrator.FormatDateAlongTime(dtPrices.Rows(i)("CreatedDateTime")) & "','0001','" & modIntegrator.FormatDateAlongTime(dtPrices.Rows(i)("ModifiedDateTime")) & _
                        "','" & modIntegrator.FixQuotes(dtPrices.Rows(i)("Is_Deleted")) & "'," & dtPrices.Rows(i)("WarehousePrice") & "," & dtPrices.Rows(i)("MailOrderPrice") & "," & dtPrices.Rows(i)("WebPrice") & ",'" & modIntegrator.gBranchCode & "'," & modIntegrator.GetDecimalValue(dtPrices.Rows(i)("Stock_Max_Level")) & "," & modIntegrator.GetDecimalValue(dtPrices.Rows(i)("ReOrder_Level"))
-                    modIntegrator.ExcuteQry_SqlConn_Scalar("Sp_Add_ModifyPrice_Stocks " & modIntegrator.FixQuotes(dtPrices.Rows(i)("Product_Qty_Id")) & ",'" & modIntegrator.FixQuotes(dtPrices.Rows(i)("CentralProductCode")) & "'," & modIntegrator.FixQuotes(dtPrices.Rows(i)("Number_Of_Items")) & "," & modIntegrator.FixQuotes(dtPrices.Rows(i)("Price")) & ",'0001','" & modIntegrator.FormatDateAlongTime(dtPrices.Rows(i)("CreatedDateTime")) & "','0001','" & modIntegrator.FormatDateAlongTime(dtPrices.Rows(i)("ModifiedDateTime")) & _
-                           "','" & modIntegrator.FixQuotes(dtPrices.Rows(i)("Is_Deleted")) & "'," & dtPrices.Rows(i)("WarehousePrice") & "," & dtPrices.Rows(i)("MailOrderPrice") & "," & dtPrices.Rows(i)("WebPrice") & ",'" & modIntegrator.gBranchCode & "'," & modIntegrator.GetDecimalValue(dtPrices.Rows(i)("Stock_Max_Level")) & "," & modIntegrator.GetDecimalValue(dtPrices.Rows(i)("ReOrder_Level")), sqlConn)
+                    modIntegrator.ExcuteQry_SqlConn_Scalar(strCmd, sqlConn)
                 Next
                 dtPrices.Dispose()
             Catch ex As Exception

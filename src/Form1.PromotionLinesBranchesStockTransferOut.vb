@@ -24,12 +24,10 @@ Partial Public Class Form1
         Try
             Dim strSQL As String = "Select Promotion_DetailID,Promotion_MasterID,isNull(Buying_CentralProductCode,'') as Buying_CentralProductCode,isNull(Buying_Qty,'') as Buying_Qty,isNull(Getting_Qty,'') as Getting_Qty,isNull(Getting_CentralProductCode,'') as Getting_CentralProductCode,isNull(MultipleProductCodes,'') as MultipleProductCodes,isNull(Discount_Percentage,0) as Discount_Percentage,isnull(OverallBillAmount,0) as OverallBillAmount,isnull(OverallDiscountPercentage,0) as OverallDiscountPercentage,isnull(OverallDiscountFixed,0) as OverallDiscountFixed,isnull(WareHouseDiscount,0) as WareHouseDiscount,isnull(MailOrderDiscount,0) as MailOrderDiscount,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,isnull(ModifiedDateTime,'01/01/1900') as ModifiedDateTime from Promotions_Detail"
             Dim reader As SqlDataReader = GetValues_sql(strSQL, sqlConn_HO)
-            Dim strIns As String
 
             While reader.Read
 
                 'Do not change the order of the fields
-                strIns = "AddOrUpdate_PromotionsDetail " & reader.Item("Promotion_DetailID") & "," & reader.Item("Promotion_MasterID") & ",'" & FixQuotes(reader.Item("Buying_CentralProductCode")) & "'," & reader.Item("Buying_Qty") & "," & reader.Item("Getting_Qty") & ",'" & reader.Item("Getting_CentralProductCode") & "','" & reader.Item("MultipleProductCodes") & "'," & reader.Item("Discount_Percentage") & "," & reader.Item("OverallBillAmount") & "," & reader.Item("OverallDiscountPercentage") & "," & reader.Item("OverallDiscountFixed") & ",'0001','" & FormatDateAlongTime(reader.Item("CreatedDateTime")) & "','0001','" & FormatDateAlongTime(reader.Item("ModifiedDateTime")) & "'," & reader.Item("WareHouseDiscount") & "," & reader.Item("MailOrderDiscount")
                 ExecuteScalarWithParameters("AddOrUpdate_PromotionsDetail @p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8,@p9,@p10,'0001',@p11,'0001',@p12,@p13,@p14", sqlConn, _
                     reader.Item("Promotion_DetailID"), reader.Item("Promotion_MasterID"), reader.Item("Buying_CentralProductCode"), reader.Item("Buying_Qty"), reader.Item("Getting_Qty"), _
                     reader.Item("Getting_CentralProductCode"), reader.Item("MultipleProductCodes"), reader.Item("Discount_Percentage"), reader.Item("OverallBillAmount"), _
@@ -58,7 +56,6 @@ Partial Public Class Form1
         OpenConnection()
         Me.Enabled = False
         Dim ID As Decimal = GetMaxID_Upload("Promotion MasterIDS")
-        Dim flag As Boolean = False
         Dim XmlTextReader As XmlTextReader
         Try
             If FtpFile(Application.StartupPath & "\Upload\Promotions_MasterIDS.XML", False, False, "", "") = False Then
@@ -88,7 +85,6 @@ Partial Public Class Form1
         Do While Not XmlTextReader.EOF
             XmlTextReader.Read()
             If XmlTextReader.IsStartElement = False Then Exit Do
-            Dim attributeCount As Integer = XmlTextReader.AttributeCount
             Try
                 rs = FetchRs("Select TableName,IDValue from DeletedTableIDS ")
                 rs.AddNew()
@@ -114,7 +110,6 @@ Partial Public Class Form1
         OpenConnection()
         Me.Enabled = False
         Dim ID As Decimal = GetMaxID_Upload("Promotion DetailIDS")
-        Dim flag As Boolean = False
         Dim XmlTextReader As XmlTextReader
         Try
             If FtpFile(Application.StartupPath & "\Upload\Promotions_DetailIDS.XML", False, False, "", "") = False Then
@@ -144,7 +139,6 @@ Partial Public Class Form1
         Do While Not XmlTextReader.EOF
             XmlTextReader.Read()
             If XmlTextReader.IsStartElement = False Then Exit Do
-            Dim attributeCount As Integer = XmlTextReader.AttributeCount
             Try
                 rs = FetchRs("Select TableName,IDValue from DeletedTableIDS ")
                 rs.AddNew()
@@ -200,8 +194,6 @@ Partial Public Class Form1
         Try
             Dim strsql As String = "Select * from ProductMovement_Dtl where Transferred=0 and ExternalBranch=1"
             Dim reader As SqlDataReader = GetValues_sql(strsql, sqlConn)
-            Dim Sreader As SqlDataReader
-            Dim ProdID As Long
             While reader.Read
                 Dim existingCode As Object = ExecuteScalarWithParameters("select ProductMovementCode from ProductMovement_Mst where ProductMovementCode=@p0 and Br_Code=@p1", sqlConn_HO, reader.Item("ProductMovementCode"), reader.Item("Br_Code"))
                 If existingCode Is Nothing Then

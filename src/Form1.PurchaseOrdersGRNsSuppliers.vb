@@ -13,7 +13,6 @@ Partial Public Class Form1
 #Region "Export POS..."
     Private Sub cmdExportPOS_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdExportPOS.Click
         Try
-            Dim rowCount As Integer
             Dim row As DataRow
 
             Dim TempStr As String
@@ -59,7 +58,7 @@ Partial Public Class Form1
 
                 com.Parameters.Add(New SqlParameter("@error", SqlDbType.VarChar, 500)).Direction = ParameterDirection.Output
 
-                rowCount = com.ExecuteNonQuery
+                com.ExecuteNonQuery()
 
                 TempStr = GetStringValue(com.Parameters("@Error").Value)
 
@@ -103,7 +102,7 @@ Partial Public Class Form1
                 com.Parameters.Add(New SqlParameter("@StockUpdatedAt", SqlDbType.DateTime)).Value = row("StockUpdatedAt")
                 com.Parameters.Add(New SqlParameter("@error", SqlDbType.VarChar, 500)).Direction = ParameterDirection.Output
 
-                rowCount = com.ExecuteNonQuery
+                com.ExecuteNonQuery()
 
                 TempStr = GetStringValue(com.Parameters("@Error").Value)
                 If TempStr = "" Then
@@ -167,8 +166,7 @@ Partial Public Class Form1
                 com.Parameters.Add(New SqlParameter("@DownloadDateTime", SqlDbType.DateTime)).Value = CDate(row("DownloadDateTime"))
                 com.Parameters.Add(New SqlParameter("@Error", SqlDbType.VarChar, 500)).Direction = ParameterDirection.Output
 
-                Dim rowcount As Integer
-                rowcount = com.ExecuteNonQuery
+                com.ExecuteNonQuery()
 
                 Dim TempStr As String = GetStringValue(com.Parameters("@Error").Value)
                 If TempStr = "" Then

@@ -15,7 +15,6 @@ Partial Public Class Form1
         Dim Ts As String
         Dim MaxDate As DateTime
         Try
-            ADORS = New ADODB.Recordset
             ADORS = FetchRs("Select isNull(max(ModifiedDateTime),'01/01/1900') as MaxTime from Products_Colors_List")
             If (ADORS.EOF = False) Then
                 MaxDate = ADORS.Fields.Item(0).Value
@@ -47,7 +46,6 @@ Partial Public Class Form1
         Dim ADORSsize As ADODB.Recordset
 
         Try
-            ADORSsize = New ADODB.Recordset
             ADORSsize = FetchRs("Select isNull(max(ModifiedDateTime),'01/01/1900') as MaxTime from Sizes_Master")
             Dim MaxDatesize As DateTime
             If (ADORSsize.EOF = False) Then
@@ -170,7 +168,7 @@ Partial Public Class Form1
         Try
             Me.Enabled = False
             Dim ds, MaxDateTable As Data.DataTable
-            Dim ds1, Modified As Data.DataTable
+            Dim Modified As Data.DataTable
             Dim BRs As Data.DataTable
             BRs = Loaddatatable("Select BranchCode from Branches_List", GBranch_Sqlstring)
             For i As Integer = 0 To BRs.Rows.Count - 1

@@ -127,8 +127,6 @@ Partial Public Class Form1
     Private Sub cmdEmployeeWorkingHours_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEmployeeWorkingHours.Click
         OpenSQLConnection()
         Me.Enabled = False
-        Dim ST As Date = Date.Now()
-        Dim ET As Long
 
         Dim pkey As Decimal = GetMaxID_Upload("Employee Working Hours")
         Dim sql As String = "Select ClockedID,(Select Usr_Fname from User_Logins where Usr_Code=UserCode) as UserName,isNull(ClockedIn,0) as ClockedIn,isNull(ClockedInDateTime,'01/01/1900') as ClockedInDateTime,isNull(ClockedOut,0)  as ClockedOut ,isNull(ClockedOutDateTime,'01/01/1900') as ClockedOutDateTime,isNull(Pay,0) as Pay,SalaryType,'" & FixQuotes(GetStringValue(gBranchCode)) & "' as Br_Code from User_ClockIn_ClockOut where (Transferred is null or Transferred=0) "

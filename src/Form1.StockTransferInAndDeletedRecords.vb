@@ -66,9 +66,7 @@ Partial Public Class Form1
 
     Private Sub ImportStocks(ByVal BranchCode As String)
         Me.Enabled = False
-        Dim Completed As Boolean = False
         Dim MaxID As Decimal = GetMaxID_Upload("Stock In")
-        Dim fileExists As Boolean
 
         Dim reader As XmlTextReader
 
@@ -93,9 +91,6 @@ Partial Public Class Form1
         Do While reader.EOF = False
             reader.Read()
             If reader.IsStartElement = False Then Exit Do
-            Dim I As Integer
-            Dim con As Integer
-            I = reader.AttributeCount
             Dim rsStockInDtl As New ADODB.RecordsetClass
             Dim newID As Decimal
             Try
@@ -159,10 +154,8 @@ Partial Public Class Form1
         OpenConnection()
         Me.Enabled = False
         Dim MaxID As Decimal = GetMaxID_Upload("Family Group MasterIDS")
-        Dim Completed As Boolean = False
 
         Dim reader As XmlTextReader
-        Dim fileexists As Boolean
 
         Try
             If FtpFile(Application.StartupPath & "\Upload\FamilyGroup_MASTERIDS.XML", False, False, "", "") = False Then
@@ -191,9 +184,6 @@ Partial Public Class Form1
         Do While reader.EOF = False
             reader.Read()
             If reader.IsStartElement = False Then Exit Do
-            Dim I As Integer
-            Dim con As Integer
-            I = reader.AttributeCount
 
             Try
                 rs = FetchRs("Select TableName,IDValue from DeletedTableIDS ")
@@ -223,10 +213,8 @@ Partial Public Class Form1
         OpenConnection()
         Me.Enabled = False
         Dim MaxID As Decimal = GetMaxID_Upload("Family Group DetailIDS")
-        Dim Completed As Boolean = False
 
         Dim reader As XmlTextReader
-        Dim fileexists As Boolean
 
         Try
             If FtpFile(Application.StartupPath & "\Upload\FamilyGroup_DetailIDS.XML", False, False, "", "") = False Then
@@ -256,9 +244,6 @@ Partial Public Class Form1
         Do While reader.EOF = False
             reader.Read()
             If reader.IsStartElement = False Then Exit Do
-            Dim I As Integer
-            Dim con As Integer
-            I = reader.AttributeCount
 
             Try
                 rs = FetchRs("Select TableName,IDValue from DeletedTableIDS ")

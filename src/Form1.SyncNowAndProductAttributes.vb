@@ -45,8 +45,6 @@ Partial Public Class Form1
         ' Read before copying; each table's upload entry is marked done once that table finishes
         ' without error.
         Dim LastID As Decimal = GetMaxID_Upload("ProductDefinitionsList")
-        Dim SyncCode As String
-        Dim AccountCode As String
         Try
             Dim rs As DataTable
             Dim rs1 As DataTable
@@ -127,8 +125,6 @@ Partial Public Class Form1
         conn.Execute("Update ProductPacksLinking set ModifiedDateTime='01/01/1900' where ModifiedDateTime is Null")
         Me.Enabled = False
         Dim LastID As Decimal = GetMaxID_Upload("ProductPacksLinking")
-        Dim SyncCode As String
-        Dim AccountCode As String
         Try
             Dim product_rs As DataTable
             Dim rs1 As DataTable

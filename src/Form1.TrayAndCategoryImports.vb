@@ -45,7 +45,6 @@ Partial Public Class Form1
     Private Sub cmdImportVAT_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdImportVAT.Click
         Dim ID As Decimal
         Dim rsMain As SqlClient.SqlDataReader
-        Dim sStr As String
         Call OpenSQLConnection()
         ' The form stays disabled for the whole upload so it cannot be started twice, and every
         ' exit path below re-enables it.
@@ -79,7 +78,6 @@ Partial Public Class Form1
     Private Sub cmdUnitOfMeasure_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUnitOfMeasure.Click
         Dim ID As Decimal
         Dim rsMain As SqlClient.SqlDataReader
-        Dim sStr As String
 
         Call OpenSQLConnection()
         Me.Enabled = False
@@ -107,14 +105,12 @@ Partial Public Class Form1
     Private Sub CmdCategories_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CmdCategories.Click
         Dim ID As Decimal
         Dim rsMain As SqlClient.SqlDataReader
-        Dim sStr As String
         Dim dtd As DateTime
         Dim rs As ADODB.Recordset
         Call OpenSQLConnection()
         Me.Enabled = False
         ID = GetMaxID_Upload("Categories")
         Try
-            rs = New ADODB.Recordset
             ' MAX with no GROUP BY always returns one row, so EOF is false in practice. On an
             ' empty table isNull gives 1900, so every head-office row is newer and all are copied.
             ' The '99999' row is left out of the cutoff.
@@ -150,14 +146,12 @@ Partial Public Class Form1
     Private Sub cmdSubCategories_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSubCategories.Click
         Dim ID As Decimal
         Dim rsMain As SqlClient.SqlDataReader
-        Dim sStr As String
         Dim dtd As DateTime
         Dim rs As ADODB.Recordset
         Call OpenSQLConnection()
         Me.Enabled = False
         ID = GetMaxID_Upload("Sub Categories")
         Try
-            rs = New ADODB.Recordset
             rs = FetchRs("Select isNull(max(ModifiedDateTime),'01/01/1900') as MaxTime from SubCategories  where category_id2<>'99999'")
             If rs.EOF = False Then
                 dtd = CDate(rs.Fields(0).Value)
@@ -185,14 +179,12 @@ Partial Public Class Form1
     Private Sub cmdImportBrands_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdImportBrands.Click
         Dim ID As Decimal
         Dim rsMain As SqlClient.SqlDataReader
-        Dim sStr As String
         Dim dtd As DateTime
         Dim rs As ADODB.Recordset
         Call OpenSQLConnection()
         Me.Enabled = False
         ID = GetMaxID_Upload("Brands")
         Try
-            rs = New ADODB.Recordset
             rs = FetchRs("Select isNull(max(ModifiedDateTime),'01/01/1900') as MaxTime from Product_Categories_Level2  where category_id2<>'99999'")
             If rs.EOF = False Then
                 dtd = CDate(rs.Fields(0).Value)

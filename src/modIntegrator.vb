@@ -394,7 +394,6 @@ Module modIntegrator
         End Try
     End Sub
     Public Function FormatDateAlongTime(ByVal dt As Date) As String
-        Dim strArray = Split(dt, "/")
         ' Output follows the current culture's short date and time formats.
         FormatDateAlongTime = FormatDateTime(dt, DateFormat.ShortDate) & " " & FormatDateTime(dt, DateFormat.ShortTime)
     End Function
