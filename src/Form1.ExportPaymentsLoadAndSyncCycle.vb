@@ -199,7 +199,7 @@ Partial Public Class Form1
 
         Try
 
-            If conn.State <> 1 Then
+            If conn.State <> ObjectStateEnum.adStateOpen Then
                 UploadStarted = False
                 OpenConnection()
             End If
@@ -271,7 +271,7 @@ Partial Public Class Form1
                 conn.Execute("Update Branch_Information set LastLoadedTime='" & FormatDateAlongTime(Date.Now) & "'")
             End If
 
-            If rsUpdate.State = 1 Then
+            If rsUpdate.State = ObjectStateEnum.adStateOpen Then
                 rsUpdate.Close()
             End If
 

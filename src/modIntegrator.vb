@@ -334,9 +334,8 @@ Module modIntegrator
         Try
             FetchRs = New ADODB.Recordset
             Dim rs2 As New ADODB.Recordset
-            ' Cursor 1 and lock 3 are keyset and optimistic, which callers need for AddNew and
-            ' Update.
-            rs2.Open(str, conn, 1, 3)
+            ' A keyset cursor with optimistic locking, which callers need for AddNew and Update.
+            rs2.Open(str, conn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             Return rs2
         Catch ee As Exception
             ' On these connection errors all four connection objects are rebuilt and reopened. The
@@ -361,7 +360,7 @@ Module modIntegrator
         Try
             FetchRs_HO = New ADODB.Recordset
             Dim rs2 As New ADODB.Recordset
-            rs2.Open(str, conn_HO, 1, 3)
+            rs2.Open(str, conn_HO, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             Return rs2
         Catch ee As Exception
             WriteErrorLog(Err.Description, "GetDetails")
@@ -403,7 +402,7 @@ Module modIntegrator
             ' The "top 1" select is only there to open a cursor for AddNew on the log table. It is
             ' opened here rather than through FetchRs, which logs its own failures through this
             ' function; an entry that the log cannot take is dropped.
-            rs.Open("Select top 1 * from ErrorLogTable", conn, 1, 3)
+            rs.Open("Select top 1 * from ErrorLogTable", conn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             rs.AddNew()
             rs.Fields("ErrorAt").Value = ErrorAt
             rs.Fields("ErrorDescription").Value = ErrDescription

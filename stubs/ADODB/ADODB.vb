@@ -13,6 +13,7 @@ Namespace ADODB
 
     Public Enum CursorTypeEnum
         adOpenForwardOnly = 0
+        adOpenKeyset = 1
         adOpenDynamic = 2
     End Enum
 
