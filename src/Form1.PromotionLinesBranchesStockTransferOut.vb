@@ -56,7 +56,7 @@ Partial Public Class Form1
         OpenConnection()
         Me.Enabled = False
         Dim ID As Decimal = GetMaxID_Upload("Promotion MasterIDS")
-        Dim XmlTextReader As XmlTextReader
+        Dim reader As XmlTextReader
         Try
             If FtpFile(Application.StartupPath & "\Upload\Promotions_MasterIDS.XML", False, False, "", "") = False Then
                 conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & ID)
@@ -69,37 +69,37 @@ Partial Public Class Form1
                 Me.Enabled = True
                 Exit Sub
             End If
-            XmlTextReader = New XmlTextReader(Application.StartupPath & "\Upload\Promotions_MasterIDS.XML")
+            reader = New XmlTextReader(Application.StartupPath & "\Upload\Promotions_MasterIDS.XML")
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdImportedDeletedPromotionMasterIDS_Click")
             Me.Enabled = True
             Exit Sub
         End Try
-        XmlTextReader.WhitespaceHandling = WhitespaceHandling.None
-        XmlTextReader.XmlResolver = Nothing
-        XmlTextReader.Read()
-        XmlTextReader.Read()
+        reader.WhitespaceHandling = WhitespaceHandling.None
+        reader.XmlResolver = Nothing
+        reader.Read()
+        reader.Read()
         OpenConnection()
         conn.Execute("Delete from DeletedTableIDS where TableName='Promotions Master'")
         Dim rs As New Recordset
-        Do While Not XmlTextReader.EOF
-            XmlTextReader.Read()
-            If XmlTextReader.IsStartElement = False Then Exit Do
+        Do While Not reader.EOF
+            reader.Read()
+            If reader.IsStartElement = False Then Exit Do
             Try
                 rs = FetchRs("Select TableName,IDValue from DeletedTableIDS ")
                 rs.AddNew()
                 rs.Fields("TableName").Value = "Promotions Master"
-                rs.Fields("IDValue").Value = XmlTextReader.GetAttribute(0)
+                rs.Fields("IDValue").Value = reader.GetAttribute(0)
                 rs.Update()
                 rs.Close()
             Catch ex As Exception
                 WriteErrorLog(Err.Description, "cmdImportedDeletedPromotionMasterIDS_Click")
-                XmlTextReader.Close()
+                reader.Close()
                 Me.Enabled = True
                 Exit Sub
             End Try
         Loop
-        XmlTextReader.Close()
+        reader.Close()
         conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & ID)
         conn.Execute("Delete from Promotions_Detail where Promotion_MasterID not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Master')")
         conn.Execute("Delete from Promotions_Master where Promotion_Id not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Master')")
@@ -110,7 +110,7 @@ Partial Public Class Form1
         OpenConnection()
         Me.Enabled = False
         Dim ID As Decimal = GetMaxID_Upload("Promotion DetailIDS")
-        Dim XmlTextReader As XmlTextReader
+        Dim reader As XmlTextReader
         Try
             If FtpFile(Application.StartupPath & "\Upload\Promotions_DetailIDS.XML", False, False, "", "") = False Then
                 conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & ID)
@@ -123,37 +123,37 @@ Partial Public Class Form1
                 Me.Enabled = True
                 Exit Sub
             End If
-            XmlTextReader = New XmlTextReader(Application.StartupPath & "\Upload\Promotions_DetailIDS.XML")
+            reader = New XmlTextReader(Application.StartupPath & "\Upload\Promotions_DetailIDS.XML")
         Catch ex As Exception
             WriteErrorLog(Err.Description, "cmdImportedDeletedPromotionDetailIDS_Click")
             Me.Enabled = True
             Exit Sub
         End Try
-        XmlTextReader.WhitespaceHandling = WhitespaceHandling.None
-        XmlTextReader.XmlResolver = Nothing
-        XmlTextReader.Read()
-        XmlTextReader.Read()
+        reader.WhitespaceHandling = WhitespaceHandling.None
+        reader.XmlResolver = Nothing
+        reader.Read()
+        reader.Read()
         OpenConnection()
         conn.Execute("Delete from DeletedTableIDS where TableName='Promotions Detail'")
         Dim rs As New Recordset
-        Do While Not XmlTextReader.EOF
-            XmlTextReader.Read()
-            If XmlTextReader.IsStartElement = False Then Exit Do
+        Do While Not reader.EOF
+            reader.Read()
+            If reader.IsStartElement = False Then Exit Do
             Try
                 rs = FetchRs("Select TableName,IDValue from DeletedTableIDS ")
                 rs.AddNew()
                 rs.Fields("TableName").Value = "Promotions Detail"
-                rs.Fields("IDValue").Value = XmlTextReader.GetAttribute(0)
+                rs.Fields("IDValue").Value = reader.GetAttribute(0)
                 rs.Update()
                 rs.Close()
             Catch ex As Exception
                 WriteErrorLog(Err.Description, "cmdImportedDeletedPromotionDetailIDS_Click")
-                XmlTextReader.Close()
+                reader.Close()
                 Me.Enabled = True
                 Exit Sub
             End Try
         Loop
-        XmlTextReader.Close()
+        reader.Close()
         conn.Execute("Update BranchUploadStatus set Status=1 where TableLinkedID=" & ID)
         conn.Execute("Delete from Promotions_Detail where Promotion_DetailID not in (Select IDValue from DeletedTableIDS where  TableName='Promotions Detail')")
 

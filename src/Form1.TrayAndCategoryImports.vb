@@ -87,7 +87,7 @@ Partial Public Class Form1
             rsMain = GetValues_sql("Select Unit_Id,Unit_Name,isNull(Description,'') as Description,Is_Deleted,CreatedBy,CreatedDateTime,ModifiedBy,ModifiedDateTime,Br_Code from Unit_Of_Measure", sqlConn_HO)
             Do While rsMain.Read
                 ' The literal "0001" is passed in place of the row's CreatedBy and ModifiedBy.
-                Call ExecuteProcedure("AddOrModify_UnitofMeasure", rsMain.Item("Unit_Id"), CStr(rsMain.Item("Unit_Name")), CStr(rsMain.Item("Description")), CStr(rsMain.Item("Is_Deleted")), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), "0001", FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(gBranchCode))
+                Call ExecuteProcedure("AddOrModify_UnitofMeasure", rsMain.Item("Unit_Id"), CStr(rsMain.Item("Unit_Name")), CStr(rsMain.Item("Description")), CStr(rsMain.Item("Is_Deleted")), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), "0001", FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), gBranchCode)
 
             Loop
             rsMain.Close()
@@ -127,7 +127,7 @@ Partial Public Class Form1
             rsMain = GetValues_sql("Select Category_Id1,Category_Name1,isNull(Description1,'') as Description1,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime,Is_Deleted,IsProduct,100 as MaxDiscount from Product_Categories_Level1 where ModifiedDateTime>='" & FormatDateAlongTime(dtd) & "'  order by ModifiedDateTime", sqlConn_HO)
             Do While rsMain.Read
                 ' MaxDiscount is always 100, taken from the query constant.
-                Call ExecuteProcedure("AddOrUpdateCategory", rsMain.Item("Category_Id1"), CStr(rsMain.Item("Category_Name1")), CStr(rsMain.Item("Description1")), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), "0001", FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(rsMain.Item("Is_Deleted")), IIf(rsMain.Item("IsProduct") = True, 1, 0), rsMain.Item("MaxDiscount"), CStr(gBranchCode))
+                Call ExecuteProcedure("AddOrUpdateCategory", rsMain.Item("Category_Id1"), CStr(rsMain.Item("Category_Name1")), CStr(rsMain.Item("Description1")), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), "0001", FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(rsMain.Item("Is_Deleted")), IIf(rsMain.Item("IsProduct") = True, 1, 0), rsMain.Item("MaxDiscount"), gBranchCode)
 
             Loop
             rsMain.Close()
@@ -161,7 +161,7 @@ Partial Public Class Form1
             Do While rsMain.Read
                 ' This procedure takes nine arguments with a single "0001". Keep this order in
                 ' step with AddOrUpdate_SubCategory.
-                Call ExecuteProcedure("AddOrUpdate_SubCategory", rsMain.Item("Category_Id2"), CStr(rsMain.Item("Category_Name2")), CStr(rsMain.Item("Description2")), rsMain.Item("Category_Id1"), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(rsMain.Item("Is_Deleted")), CStr(gBranchCode))
+                Call ExecuteProcedure("AddOrUpdate_SubCategory", rsMain.Item("Category_Id2"), CStr(rsMain.Item("Category_Name2")), CStr(rsMain.Item("Description2")), rsMain.Item("Category_Id1"), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(rsMain.Item("Is_Deleted")), gBranchCode)
 
             Loop
             rsMain.Close()
@@ -194,7 +194,7 @@ Partial Public Class Form1
             ' categories.
             rsMain = GetValues_sql("Select Category_Id2,Category_Name2,isNull(Description2,'') as Description2,Category_ID1,isnull(CreatedDateTime,'01/01/1900') as CreatedDateTime,ModifiedDateTime,Is_Deleted from Product_Categories_Level2 where ModifiedDateTime>='" & FormatDateAlongTime(dtd) & "'  order by ModifiedDateTime", sqlConn_HO)
             Do While rsMain.Read
-                Call ExecuteProcedure("AddOrUpdate_Brand", rsMain.Item("Category_Id2"), CStr(rsMain.Item("Category_Name2")), CStr(rsMain.Item("Description2")), rsMain.Item("Category_Id1"), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(rsMain.Item("Is_Deleted")), CStr(gBranchCode))
+                Call ExecuteProcedure("AddOrUpdate_Brand", rsMain.Item("Category_Id2"), CStr(rsMain.Item("Category_Name2")), CStr(rsMain.Item("Description2")), rsMain.Item("Category_Id1"), "0001", FormatDateAlongTime(CDate(rsMain.Item("CreatedDateTime"))), FormatDateAlongTime(CDate(rsMain.Item("ModifiedDateTime"))), CStr(rsMain.Item("Is_Deleted")), gBranchCode)
 
             Loop
             rsMain.Close()
